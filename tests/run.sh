@@ -1,0 +1,9 @@
+#!/usr/bin/env bash
+# Builds every part and runs all tests against a fresh, empty schema.
+set -eo pipefail
+cd "$(dirname "$0")/.."
+bash start.sh --fresh --services
+export LANG=pt_BR.UTF-8 MONO_IOMAP=all DOTNET_CLI_UI_LANGUAGE=en
+dotnet build Distribuidora.slnx -nologo -v q
+xvfb-run -a dotnet test tests/Distribuidora.Tests --no-build 2>&1 | tee /tmp/elrivo-test.log
+grep -E '^(Passed|Failed)!' /tmp/elrivo-test.log | sed -E 's/.*Failed: *([0-9]+), Passed: *([0-9]+).*/\2 passed, \1 failed/'
