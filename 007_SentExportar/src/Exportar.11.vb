@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Partial Public Class Exportar
 
-    Private funcion As Funcion.Funcion
+    Private funcion As New Funcion.Funcion
 
     ''' <summary>
     ''' Copies each product row read on the first connection into PRODUCTO on the second connection.

@@ -508,4 +508,76 @@ Partial Public Class Exportar
         Return True
     End Function
 
+    ''' <summary>
+    ''' Inserts into FACTURA_DETALLE the lines of the invoices Exportar_VENTAS writes (yesterday's
+    ''' family 2 sales), one row per invoice, product and discount. A line already there is
+    ''' skipped, so a second run adds nothing.
+    ''' </summary>
+    Public Function Exportar_VENTASDETALLE(ByVal codEmpresa As Long, ByVal dtCodigos As DataTable, Optional ByVal FAMILIA As String = "") As Boolean
+        If (dtCodigos.Rows.Count() = 0) Then
+            MsgBox("No existe código de Sucursal - Empresa")
+            Return False
+        End If
+
+        ser1.Abrir(sqlc1)
+        ser2.Abrir(sqlc2)
+
+        Try
+            Me.dtDatos.Rows.Clear()
+            sql1 = ""
+            ' ID_FACTURA is the CODVENTA that FACTURA holds. TOTAL is the line amount after its
+            ' discount, e.g. 2 x 10000 at 10% gives 18000.
+            sql1 = "select VT.CODVENTA AS ID_FACTURA, cast(VT.NUMVENTA as numeric(18,0)) AS NRO_FACTURA," & _
+           " VD.CODPRODUCTO AS ID_PRODUCTO, sum(VD.CANTIDADVENTA) AS CANTIDAD," & _
+           " max(cast(VD.PRECIOVENTABRUTO as float)) AS PRECIO, cast(VD.[DESC] as float) AS DESCUENTO," & _
+           " max(cast(VD.IVA as float)) AS IVA," & _
+           " sum(cast(VD.CANTIDADVENTA * VD.PRECIOVENTABRUTO * (100 - VD.[DESC]) / 100 as float)) AS TOTAL" & _
+           " from ventas VT inner join VENTASDETALLE VD on VD.CODVENTA=VT.CODVENTA" & _
+           " inner join PRODUCTOS P on P.CODPRODUCTO=VD.CODPRODUCTO" & _
+           " inner join CLIENTES C  on C.CODCLIENTE=VT.CODCLIENTE" & _
+           " inner join VENDEDOR V  on V.CODVENDEDOR=VT.CODVENDEDOR" & _
+           " WHERE V.CODEMPRESA = 1 and CODFAMILIA=2 " & _
+           " AND VT.FECHAVENTA='" & Now.AddDays(-1).ToShortDateString & "' " & _
+           " group by VT.CODVENTA, VT.NUMVENTA, VD.CODPRODUCTO, VD.[DESC] "
+
+            cmd1.Connection = sqlc1
+            cmd1.CommandText = sql1
+            cmd1.CommandTimeout = 300000
+
+            dtDatos = New DataTable
+            da1 = New SqlClient.SqlDataAdapter(cmd1)
+            da1.Fill(dtDatos)
+
+            For i As Integer = 0 To dtDatos.Rows.Count - 1
+                ' A failing line is skipped silently.
+                Try
+                    Me.sql2 = "declare @CODEXISTE as int " & vbCrLf & _
+                        " select @CODEXISTE = isnull((select count(*) from FACTURA_DETALLE where id_factura = @id_factura " & vbCrLf & _
+                        " and id_producto = @id_producto and descuento = @descuento), 0) " & vbCrLf & _
+                        " if @CODEXISTE = 0 " & vbCrLf & _
+                        " begin " & vbCrLf & _
+                        " insert into FACTURA_DETALLE (id_factura, nro_factura, id_producto, cantidad, precio, descuento, iva, total) " & vbCrLf & _
+                        " values(@id_factura, @nro_factura, @id_producto, @cantidad, @precio, @descuento, @iva, @total) " & vbCrLf & _
+                        " end "
+                    cmd2 = New SqlClient.SqlCommand(sql2, sqlc2)
+                    cmd2.CommandTimeout = 300000
+                    For Each columna As String In New String() {"id_factura", "nro_factura", "id_producto", "cantidad", "precio", "descuento", "iva", "total"}
+                        cmd2.Parameters.AddWithValue("@" & columna, Me.dtDatos.Rows(i).Item(columna))
+                    Next
+                    cmd2.ExecuteNonQuery()
+                Catch ex As Exception
+
+                End Try
+            Next
+
+        Catch ex As Exception
+            MsgBox(ex.ToString)
+            Return False
+        Finally
+            ser1.Cerrar(sqlc1)
+            ser2.Cerrar(sqlc2)
+        End Try
+        Return True
+    End Function
+
 End Class

@@ -411,6 +411,167 @@ Partial Public Class Exportar
 
     End Function
 
+    ''' <summary>
+    ''' Writes the orders of the date or range (condicionFecha, on PE.FECHAPEDIDO) into
+    ''' TRANSACCIONVENTA and DETALLETRANSACCIONVENTA the way Exportar_TransaccionVenta writes sales,
+    ''' keyed by NROPEDIDO with no NROFACTURA. Lines are priced by the client's price list. An order
+    ''' or line already there is not written again; a line that fails goes to a Reg_Error file.
+    ''' </summary>
+    Public Function Exportar_TransaccionPedido(ByVal codEmpresa As Long, ByVal dtCodigos As DataTable, ByVal condicionFecha As String, ByVal condicionSucursal As String) As Boolean
+
+        Dim codEmpresaAJ As Long, codSucursal As Long
+
+        If dtCodigos.Rows.Count = 0 Then MsgBox("No existe código de Sucursal - Empresa") : Return False
+        Me.ser1.Abrir(Me.sqlc1)
+        Me.ser2.Abrir(Me.sqlc2)
+
+        If condicionFecha.Trim.Length > 0 Then
+            condicionFecha = " and PE.FECHAPEDIDO " & condicionFecha
+        End If
+        Try
+            For i As Integer = 0 To dtCodigos.Rows.Count - 1
+
+                dtDetalle.Rows.Clear()
+
+                codEmpresaAJ = dtCodigos.Rows(i).Item("CODEMPRESA")
+                codSucursal = dtCodigos.Rows(i).Item("CODSUCURSAL")
+
+                sql1 = " select PE.CODPEDIDO, " & vbNewLine & _
+                        " cast(max(PE.NUMPEDIDO) as numeric(18,0)) as NUMPEDIDO, " & vbNewLine & _
+                        " case when len(max(CL.CONDICIONVENTA)) > 0 then max(CL.CONDICIONVENTA) " & vbNewLine & _
+                        " else max(CL.NUMCLIENTE) end as NUMCUENTA, " & vbNewLine & _
+                        " cast(max(D.NUMDIVISION) as integer) as NUMDIVISION, " & vbNewLine & _
+                        " cast(max(VE.NUMVENDEDOR) as integer) as NUMVENDEDOR, ISNULL(CAST(RTRIM(max(VE.PUNTOEXPEDISION)) AS INTEGER),0) AS CODIGOAJ, " & vbNewLine & _
+                        " cast(max(S.NUMSUCURSAL) as integer) as NUMAGENCIA, " & vbNewLine & _
+                        " max(P.CODMONEDA) as CODMONEDA, " & vbNewLine & _
+                        " max(PE.FECHAPEDIDO) as FECHAPEDIDO, " & vbNewLine & _
+                        " rtrim(max(P.CODIGOORIGINAL)) as CODIGOORIGINAL, " & vbNewLine & _
+                        " cast(isnull(max(PR.PRECIOVENTA), 0) as numeric(18,5)) as PRECIO, " & vbNewLine & _
+                        " cast(max(I.NUMIVA) as integer) as NUMIVA, " & vbNewLine & _
+                        " cast(max(I.PORCENTAJEIVA) as numeric(18,5)) as IVA, " & vbNewLine & _
+                        " cast(sum(PD.CANTIDADPEDIDO) as numeric(18,5)) as CANTIDADPEDIDO, " & vbNewLine & _
+                        " cast(sum(PD.CANTIDADPEDIDO * isnull(PR.PRECIOVENTA, 0)) as numeric(18,5)) as MONTOTOTAL, " & vbNewLine & _
+                        " cast(sum(PD.CANTIDADPEDIDO * (isnull(PR.PRECIOVENTA, 0) - (isnull(PR.PRECIOVENTA, 0) / I.COHEFICIENTE))) as numeric(18,5)) as MONTOIVA, " & vbNewLine & _
+                        " cast(sum((PD.CANTIDADPEDIDO * isnull(PR.PRECIOVENTA, 0)) / I.COHEFICIENTE) as numeric(18,5)) as MONTONETOIVA, " & vbNewLine & _
+                        " isnull(rtrim(max(TL.NUMLISTA)), '0') as NUMLISTA " & vbNewLine & _
+                        " from PEDIDO PE " & vbNewLine & _
+                        " inner join PEDIDODETALLE PD on PE.CODPEDIDO = PD.CODPEDIDO " & vbNewLine & _
+                        " inner join SUCURSAL S on PE.CODSUCURSAL = S.CODSUCURSAL " & vbNewLine & _
+                        " inner join PRODUCTOS P on PD.CODPRODUCTO = P.CODPRODUCTO " & vbNewLine & _
+                        " inner join IVA I on P.CODIVA = I.CODIVA " & vbNewLine & _
+                        " inner join CLIENTES CL on PE.CODCLIENTE = CL.CODCLIENTE " & vbNewLine & _
+                        " inner join DIVISION D on CL.CODDIVISION = D.CODDIVISION " & vbNewLine & _
+                        " inner join VENDEDOR VE on PE.CODVENDEDOR = VE.CODVENDEDOR " & vbNewLine & _
+                        " left outer join TIPOLISTA TL on CL.CODLISTA = TL.CODLISTA " & vbNewLine & _
+                        " left outer join (select CODPRODUCTO, CODLISTA, max(PRECIOVENTA) as PRECIOVENTA from PRECIO " & vbNewLine & _
+                        "               group by CODPRODUCTO, CODLISTA) PR on PR.CODPRODUCTO = PD.CODPRODUCTO and PR.CODLISTA = CL.CODLISTA " & vbNewLine & _
+                        " where S.CODEMPRESA = " & codEmpresa & condicionFecha & condicionSucursal & vbNewLine & _
+                        " and (S.CODSUCURSAL = " & codSucursal & " or S.CODSUCURSAL in(select CODSUCURSAL from SUCURSAL where CODSUCURSALPERTENECE = " & codSucursal & ")) " & vbNewLine & _
+                        " and VE.CODESCALA in(select CODESCALA from ESCALATARJETAS where NUMESCALA = '1') " & vbNewLine & _
+                        " AND  P.CODPROVEEDOR in (select CODPROVEEDOR from PROVEEDOR where NUMPROVEEDOR = '80009641-0')  " & vbNewLine & _
+                        " group by PE.CODPEDIDO, PD.CODPRODUCTO " & vbNewLine
+                cmd1.Connection = Me.sqlc1
+                cmd1.CommandText = sql1
+                cmd1.CommandTimeout = 300000
+                da1 = New SqlClient.SqlDataAdapter(cmd1)
+                da1.Fill(dtDetalle)
+
+                For v_dc As Integer = 0 To dtDetalle.Rows.Count - 1
+                    Dim fila As DataRow = dtDetalle.Rows(v_dc)
+                    Dim v_nroCuenta As String = fila.Item("NUMCUENTA").ToString.Replace("-", "")
+                    If v_nroCuenta.Trim.Length = 0 Then v_nroCuenta = "NULL"
+                    Dim v_nroVendedor As String = IIf(fila.Item("CODIGOAJ") > 0, fila.Item("CODIGOAJ"), fila.Item("NUMVENDEDOR")).ToString
+                    If v_nroVendedor.Trim = "0" Then v_nroVendedor = "NULL"
+                    ' The deposit is the order's branch; branch 148 is agency 10, deposit 5.
+                    Dim v_nroAgencia As String = fila.Item("NUMAGENCIA").ToString
+                    Dim v_nroDeposito As String = v_nroAgencia
+                    If v_nroAgencia = "148" Then v_nroAgencia = "10" : v_nroDeposito = "5"
+
+                    Try
+                        If codEmpresaAJ = 6 Then
+                            sql2 = "" & _
+                                " declare @CODEXISTE as numeric(18,0) " & vbCrLf & _
+                                " select @CODEXISTE = isnull((select max(CODEMPRESA) from TRANSACCIONVENTA " & vbCrLf & _
+                                " where CODEMPRESA = @CODEMPRESA and NROPEDIDO = @NROPEDIDO and NROFACTURA is null), 0) " & vbCrLf & _
+                                " if @CODEXISTE = 0 " & vbCrLf & _
+                                "	begin " & vbCrLf & _
+                                "		insert into TRANSACCIONVENTA (CODEMPRESA, NROPEDIDO, NROCUENTA, " & vbCrLf & _
+                                "       CODVENDEDOR, CODDIVISION, CODAGENCIA, CODDEPOSITO, CODMONEDA, " & vbCrLf & _
+                                "       FECHAOPERACION, FECHAENTREGA, MIGRADO) " & vbCrLf & _
+                                " 		values(@CODEMPRESA, @NROPEDIDO, @NROCUENTA, " & vbCrLf & _
+                                "       @CODVENDEDOR, @CODDIVISION, @CODAGENCIA, @CODDEPOSITO, @CODMONEDA, " & vbCrLf & _
+                                "       @FECHAPEDIDO, @FECHAPEDIDO, 'S') " & vbCrLf & _
+                                "   end " & vbCrLf & _
+                                " select @CODEXISTE = isnull((select max(CODEMPRESA) from DETALLETRANSACCIONVENTA " & vbCrLf & _
+                                " where CODEMPRESA = @CODEMPRESA and NROPEDIDO = @NROPEDIDO and NROFACTURA is null " & vbCrLf & _
+                                " and NROARTICULO = @NROARTICULO), 0) " & vbCrLf & _
+                                " if @CODEXISTE = 0 " & vbCrLf & _
+                                "	begin " & vbCrLf & _
+                                "		insert into DETALLETRANSACCIONVENTA (CODEMPRESA, NROPEDIDO, CODAGENCIA, " & vbCrLf & _
+                                "       CODDEPOSITO, NROARTICULO, PRECIO, CODREGIMEN, PORCENTAJEIVA, CANTIDADPEDIDA, " & vbCrLf & _
+                                "       PRECIONETO, MONTOTOTAL, MONTOIVA, MONTONETOIVA, NROLISTAPRECIO) " & vbCrLf & _
+                                " 		values(@CODEMPRESA, @NROPEDIDO, @CODAGENCIA, " & vbCrLf & _
+                                "       @CODDEPOSITO, @NROARTICULO, @PRECIO, @CODREGIMEN, @PORCENTAJEIVA, @CANTIDADPEDIDA, " & vbCrLf & _
+                                "       @PRECIO, @MONTOTOTAL, @MONTOIVA, @MONTONETOIVA, @NROLISTAPRECIO) " & vbCrLf & _
+                                "   end " & vbCrLf & _
+                                " UPDATE TRANSACCIONVENTA SET " & vbCrLf & _
+                                "       MONTOTOTAL = ISNULL((SELECT SUM(MONTOTOTAL) FROM DETALLETRANSACCIONVENTA WHERE NROPEDIDO = @NROPEDIDO AND NROFACTURA IS NULL AND CODEMPRESA = @CODEMPRESA),0), " & vbCrLf & _
+                                "       MONTOIVA = ISNULL((SELECT SUM(MONTOIVA) FROM DETALLETRANSACCIONVENTA WHERE NROPEDIDO = @NROPEDIDO AND NROFACTURA IS NULL AND CODEMPRESA = @CODEMPRESA),0), " & vbCrLf & _
+                                "       MONTONETOIVA = ISNULL((SELECT SUM(MONTONETOIVA) FROM DETALLETRANSACCIONVENTA WHERE NROPEDIDO = @NROPEDIDO AND NROFACTURA IS NULL AND CODEMPRESA = @CODEMPRESA),0) " & vbCrLf & _
+                                " 		WHERE NROPEDIDO = @NROPEDIDO AND NROFACTURA IS NULL AND CODEMPRESA = @CODEMPRESA " & vbCrLf
+                            cmd2.Connection = Me.sqlc2
+                            cmd2.CommandText = sql2
+                            cmd2.CommandTimeout = 300000
+                            cmd2.Parameters.Clear()
+                            cmd2.Parameters.AddWithValue("@CODEMPRESA", codEmpresaAJ)
+                            cmd2.Parameters.AddWithValue("@NROPEDIDO", fila.Item("NUMPEDIDO"))
+                            cmd2.Parameters.AddWithValue("@NROCUENTA", ValorSqlNumerico(v_nroCuenta))
+                            cmd2.Parameters.AddWithValue("@CODVENDEDOR", ValorSqlNumerico(v_nroVendedor))
+                            cmd2.Parameters.AddWithValue("@CODDIVISION", fila.Item("NUMDIVISION"))
+                            cmd2.Parameters.AddWithValue("@CODAGENCIA", ValorSqlNumerico(v_nroAgencia))
+                            cmd2.Parameters.AddWithValue("@CODDEPOSITO", ValorSqlNumerico(v_nroDeposito))
+                            cmd2.Parameters.AddWithValue("@CODMONEDA", fila.Item("CODMONEDA"))
+                            cmd2.Parameters.AddWithValue("@FECHAPEDIDO", fila.Item("FECHAPEDIDO"))
+                            cmd2.Parameters.AddWithValue("@NROARTICULO", ValorSqlNumerico(fila.Item("CODIGOORIGINAL").ToString))
+                            cmd2.Parameters.AddWithValue("@PRECIO", fila.Item("PRECIO"))
+                            cmd2.Parameters.AddWithValue("@CODREGIMEN", fila.Item("NUMIVA"))
+                            cmd2.Parameters.AddWithValue("@PORCENTAJEIVA", fila.Item("IVA"))
+                            cmd2.Parameters.AddWithValue("@CANTIDADPEDIDA", fila.Item("CANTIDADPEDIDO"))
+                            cmd2.Parameters.AddWithValue("@MONTOTOTAL", fila.Item("MONTOTOTAL"))
+                            cmd2.Parameters.AddWithValue("@MONTOIVA", fila.Item("MONTOIVA"))
+                            cmd2.Parameters.AddWithValue("@MONTONETOIVA", fila.Item("MONTONETOIVA"))
+                            cmd2.Parameters.AddWithValue("@NROLISTAPRECIO", ValorSqlNumerico(fila.Item("NUMLISTA").ToString))
+                            cmd2.ExecuteNonQuery()
+                        End If
+                    Catch ex As Exception
+                        Dim errMsg As String = New Funcion.Sistema().AppPath(False)
+                        If errMsg.EndsWith("bin") Then errMsg = errMsg.Substring(0, errMsg.Length - 4)
+                        errMsg += "\Reg_Error\" & _
+                                "ErrorInsercionTransaccionPedido_" & _
+                                Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & _
+                                Now.Hour.ToString & Now.Minute.ToString & "_" & v_dc.ToString & ".txt"
+                        File.WriteAllText(errMsg, "TRANSACCIONPEDIDO;" & vbCrLf & _
+                                          "codEmpresaAJ: " & codEmpresaAJ.ToString & ";" & vbCrLf & _
+                                          "Pedido: " & fila.Item("NUMPEDIDO").ToString & ";" & vbCrLf & _
+                                          "Agencia: " & v_nroAgencia & ";" & vbCrLf & _
+                                          "Deposito: " & v_nroDeposito & ";" & vbCrLf & _
+                                          "Articulo: " & fila.Item("CODIGOORIGINAL").ToString & ";" & vbCrLf & _
+                                          "Error: " & ex.Message & ";" & vbCrLf & _
+                                          "Sentencia: " & sql2)
+                    End Try
+                Next
+            Next
+        Catch ex As Exception
+            MsgBox(ex.ToString)
+            Return False
+        Finally
+            Me.ser1.Cerrar(Me.sqlc1)
+            Me.ser2.Cerrar(Me.sqlc2)
+        End Try
+        Return True
+
+    End Function
+
     Private Shared Function ValorSqlNumerico(ByVal valor As String) As Object
         If valor = "NULL" Then Return DBNull.Value
         Return Decimal.Parse(valor, NumberStyles.Float, CultureInfo.InvariantCulture)

@@ -38,7 +38,9 @@ Public Class SentImports
               " ISNULL(LTRIM(RTRIM(SUBSTRING(TC.NUMTIPOCLIENTE,0,50))),'')" & "AS CDCLASS2, " & _
               " ISNULL(LTRIM(RTRIM(SUBSTRING(CIU.NUMCIUDAD,1,50))),'') AS CDCITY, " & _
               " ISNULL(LTRIM(RTRIM(V.NUMVENDEDOR)),0) AS CDREGION, " & _
-              " ISNULL(LTRIM(RTRIM(SUBSTRING(C.DIRECCION,1,50))),'') AS NMADDRESS " & _
+              " ISNULL(LTRIM(RTRIM(SUBSTRING(C.DIRECCION,1,50))),'') AS NMADDRESS, " & _
+              " 'LATAM' AS cdStoreBrand, '0' AS nrAddress, '' AS dsAddressComplement, '' AS nrZipCode, " & _
+              " ISNULL(LTRIM(RTRIM(SUBSTRING(C.BARRIO,1,50))),'') AS nmNeighborhood " & _
               " FROM CLIENTES C" & _
               " INNER JOIN TIPOCLIENTE TC ON TC.CODTIPOCLIENTE = C.CODTIPOCLIENTE" & _
               " JOIN ZONA Z ON Z.CODZONA = C.CODZONA" & _
@@ -370,7 +372,7 @@ Public Class SentImports
               " ON P.CODPRODUCTO = PS.CODPRODUCTO " & _
               " INNER JOIN SUCURSAL SU ON PS.CODSUCURSAL = SU.CODSUCURSAL " & _
               " WHERE P.PRODUCTOACTIVO = 1 AND P.CODEMPRESA = " & codempresa & " " & _
-              " AND P.CODIGOORIGINAL IS NOT NULL AND P.CODIGOORIGINAL> 9999 AND P.CODIGOORIGINAL< 100000000 " & _
+              " AND P.CODIGOORIGINAL IS NOT NULL AND P.CODIGOORIGINAL> 9999 AND P.CODIGOORIGINAL< 100000000 " & condiciones & _
               " GROUP BY P.CODIGOORIGINAL " & _
               " ORDER BY P.CODIGOORIGINAL "
 
