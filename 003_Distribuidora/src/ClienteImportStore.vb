@@ -4,7 +4,7 @@ Public Class ClienteImportStore
     Inherits System.Windows.Forms.Form
 
     Private CargarDatos As Boolean = True
-    Private SentCliente As SentClientes.Clientes
+    Private SentCliente As SentImport.SentImports
     Private funcionCadena As Funcion.Cadenas
     Private dtCodigo, dtDescripcion As DataTable
     Private AA, MM, DD, HH, MIN, SS, FECHA As String
@@ -34,7 +34,7 @@ Public Class ClienteImportStore
 	Public Sub New()
 		MyBase.New()
 
-        SentCliente = New SentClientes.Clientes
+        SentCliente = New SentImport.SentImports
         funcionCadena = New Funcion.Cadenas
 		'Requerido para el Diseñador de Windows Forms
 		

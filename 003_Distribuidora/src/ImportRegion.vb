@@ -1,6 +1,6 @@
 Public Class ImportRegion
     Private CargarDatos As Boolean = True
-    Private SentCliente As New SentClientes.Clientes
+    Private SentCliente As New SentImport.SentImports
     Private funcionCadena As New Funcion.Cadenas
     Private dtCodigo As DataTable
     Private dtDescripcion As DataTable

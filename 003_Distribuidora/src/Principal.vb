@@ -127,9 +127,11 @@ Module Principal
 
         ExportarDatos = New ExportarDatosBase
         ExportarDatos.Tag = 0
-        ' Entrar was set to 0 just above, so the program ends at the check below unless it is
-        ' changed while this modal dialog is open.
+        ' Entrar was set to 0 just above; the login form Acceso sets it when it accepts a user, so
+        ' the program ends at the check below only when the login is cancelled.
         ExportarDatos.ShowDialog()
+        Acceso = New Acceso
+        Acceso.ShowDialog()
 
         If Entrar = 0 Then
             End

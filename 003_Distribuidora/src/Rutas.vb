@@ -10,7 +10,7 @@ Imports System.IO
 Public Class Rutas
     Inherits System.Windows.Forms.Form
     Dim CargarDatos As Boolean = True
-    Dim SentRutas As New sentRutas.Rutas
+    Dim SentRutas As New SentImport.SentImports
     Dim funcionCadena As New Funcion.Cadenas
     Dim dtCodigo As DataTable
     Dim dtDescripcion As DataTable

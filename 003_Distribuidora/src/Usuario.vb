@@ -9,7 +9,7 @@ Public Class Usuario
     Dim sentFuncion As New Funcion.Funcion
 
     Dim sentUsuario As New sentUsuario.Usuario
-    Dim sentModulo As New SentModulos.Modulos
+    Dim sentModulo As New sentUsuario.Usuario
 
     Dim estado As Integer = 0
     Dim ann As New Funcion.Sistema
