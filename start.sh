@@ -15,8 +15,9 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/21) 2>/dev/null; then
     -u '<FTP_USER>' -P '<FTP_PASSWORD>' > /tmp/elrivo-ftp.log 2>&1 &
   sleep 1
 fi
+mkdir -p /tmp/elrivo   # UbicaciónTxt of ElriVo.xml: where the interface files go
 [ $services = 1 ] && exit 0
 dotnet build 003_Distribuidora/src/Distribuidora.vbproj -nologo -v q
 cd 003_Distribuidora/src/bin/Debug
 export LANG=pt_BR.UTF-8 MONO_IOMAP=all
-if [ -n "$DISPLAY" ]; then exec mono Distribuidora.exe; else exec xvfb-run -a mono Distribuidora.exe; fi
+if [ -n "$DISPLAY" ]; then exec mono Distribuidora.exe; else exec xvfb-run -a -s "-screen 0 1280x1024x24" mono Distribuidora.exe; fi

@@ -27,20 +27,8 @@ Public Class Acceso
             Exit Sub
         End If
 
-        Dim ser As New BD.ABD
-        Dim cnn As SqlClient.SqlConnection = ser.Abrir()
-        Dim cmd As New SqlClient.SqlCommand("SELECT CODUSUARIO, NIVELCUENTA FROM USUARIO WHERE DESUSUARIO = @DESUSUARIO " & _
-            "AND PASSUSUARIO = @PASSUSUARIO AND CODEMPRESA = @CODEMPRESA", cnn)
-        cmd.Parameters.AddWithValue("@DESUSUARIO", cboUsuario.Text)
-        cmd.Parameters.AddWithValue("@PASSUSUARIO", txtPassword.Text)
-        cmd.Parameters.AddWithValue("@CODEMPRESA", EmpCodigo)
-        Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader()
-        dr.Read()
-        UsuCodigo = dr("CODUSUARIO")
-        UsuNivel = dr("NIVELCUENTA")
-        dr.Close()
-        ser.Cerrar(cnn)
-
+        UsuCodigo = funcion.Validar_Tabla("CODUSUARIO", "USUARIO", "DESUSUARIO", cboUsuario.Text, EmpCodigo)
+        UsuNivel = funcion.Descripcion_Tabla("NIVELCUENTA", "USUARIO", "DESUSUARIO", cboUsuario.Text, EmpCodigo)
         UsuDescripcion = cboUsuario.Text
         UsuPassword = txtPassword.Text
         Entrar = 1
