@@ -2,7 +2,8 @@
 Public Class ArranqueTests
 
     Private Sub Datos()
-        Ayuda.Empresa("USUARIO", "PARAMETROS", "MODULOS", "SISTEMAS")
+        Ayuda.Empresa("USUARIO", "PARAMETROS", "MODULOS", "SISTEMAS", "SUCURSAL")
+        Ejecutar(False, "INSERT INTO SUCURSAL (CODSUCURSAL, CODEMPRESA, DESSUCURSAL, NUMSUCURSAL) VALUES (1, 1, 'CENTRAL', '1')")
         Ejecutar(False, "INSERT INTO USUARIO (CODUSUARIO, CODEMPRESA, DESUSUARIO, PASSUSUARIO, NIVELCUENTA) VALUES (7, 1, 'ANA', 'clave', 2)")
         Ejecutar(False, "INSERT INTO PARAMETROS (CODEMPRESA, CUENTACOMPRA, CUENTATEMPORAL1, CUENTATEMPORAL2, CUENTATEMPORAL3, CUENTATEMPORAL4) VALUES (1, 11, 12, 13, 14, 15)")
         Ejecutar(False, "INSERT INTO SISTEMAS (CODSISTEMAS, CODEMPRESA, DESSISTEMAS, NUMSISTEMAS) VALUES (1, 1, 'DISTRIBUIDORA', '10')")
@@ -37,7 +38,9 @@ Public Class ArranqueTests
                                    Next
                                End Sub
         reloj.Start()
-        Principal.Main()
+        Using m As New Mensajes
+            Principal.Main()
+        End Using
         reloj.Dispose()
 
         Assert.Equal({"Acceso", "MDIStock"}, vistas.ToArray)
