@@ -288,13 +288,13 @@ Public Class ExportarTransaccionesMovil
     End Function
 
     ''' <summary>
-    ''' Dates are compared as FechaCadena strings, so the order follows their text format. Branch
-    ''' numbers are also compared as trimmed text, so "10" counts as less than "9".
+    ''' Dates are compared as dates. Branch numbers are compared as trimmed text, so "10" counts
+    ''' as less than "9".
     ''' </summary>
     Private Function ValidarFiltros() As Boolean
         If CheckBox1.Checked = True Then
             If Not Fecha1.FechaCadena = "" And Not Fecha2.FechaCadena = "" Then
-                If Fecha1.FechaCadena > Fecha2.FechaCadena Then
+                If Fecha1.FechaDate > Fecha2.FechaDate Then
                     MessageBox.Show("La fecha Desde no puede ser mayor a la fecha Hasta.", "VERIFICAR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Fecha2.Text = ""
                     Fecha2.Focus()
@@ -506,7 +506,7 @@ Public Class ExportarTransaccionesMovil
                 ' CodigoAJ.xml is loaded again for each branch row.
                 docu.Load(archi.FullName)
 
-                For Each enumerador In docu("configuration")("Codigo")
+                For Each enumerador In docu("codigos")
                     If enumerador.Name = "add" Then
                         ' The key is "SUCURSAL-" plus the trimmed branch number; for example,
                         ' NUMSUCURSAL "01 " matches "SUCURSAL-01". Every matching entry adds a

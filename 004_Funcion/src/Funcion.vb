@@ -41,11 +41,11 @@ Public Class Funcion
         Return CLng(resultado)
     End Function
 
-    ''' <summary>campo of the row whose campoWhere is valor, as text, or "0".</summary>
+    ''' <summary>campo of the row whose campoWhere is valor, as text without the padding of a char column, or "0".</summary>
     Public Function Descripcion_Tabla(ByVal campo As String, ByVal tabla As String, ByVal campoWhere As String, ByVal valor As Object, ByVal empresa As Object) As String
         Dim resultado As Object = Primero(ser, Consulta(campo, tabla, campoWhere), valor, empresa)
         If resultado Is Nothing Then Return "0"
-        Return CStr(resultado)
+        Return RTrim(CStr(resultado))
     End Function
 
     ''' <summary>
