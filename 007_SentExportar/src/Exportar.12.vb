@@ -63,13 +63,13 @@ Partial Public Class Exportar
                 " case  when RTRIM(LTRIM(MAX(C.RUC)))= '' then ltrim(MAX(C.NUMCEDULA)) else RTRIM(LTRIM(MAX(C.RUC))) END as RUC, " & _
                 "  LTRIM(MAX(C.DIRECCION)) AS DIRECCION , " & _
                 " " & vbCrLf & _
-                               "   case when LTRIM(MAX(len(C.TELEFONO))) >15 then substring (max(C.TELEFONO),1,15) else  LTRIM(MAX(len(C.TELEFONO))) end AS TELEFONO, " & _
+                               "   case when LTRIM(MAX(len(C.TELEFONO))) >15 then substring (max(C.TELEFONO),1,15) else  LTRIM(MAX(C.TELEFONO)) end AS TELEFONO, " & _
                           "  IsNull(LTRIM(MAX(C.GPS_LATITUD)),'') AS LATITUD, " & _
                           "  IsNull(LTRIM(MAX(C.GPS_LONGITUD)),'') AS LONGITUD, " & _
                           "  LTRIM(MAX(VT.CODVENDEDOR)) AS FK_TRABAJADOR,  " & _
                           " " & vbCrLf & _
                           " LTRIM(MAX(T.CODLISTA)) AS FK_TIPOPRECIO, " & _
-                          " case when LTRIM(MAX(len(C.observacion))) >150 then substring (max(C.OBSERVACION),1,150) else  LTRIM(MAX(len(C.OBSERVACION))) end AS OBSERVACIONES, '' AS URL_IMAGEN,  " & _
+                          " case when LTRIM(MAX(len(C.observacion))) >150 then substring (max(C.OBSERVACION),1,150) else  LTRIM(MAX(C.OBSERVACION)) end AS OBSERVACIONES, '' AS URL_IMAGEN,  " & _
                           " " & vbCrLf & _
                           " ISNULL(LTRIM(MAX(C.ESTADOCLIENTE)),'0') AS ESTADO, " & _
                           " ISNULL(LTRIM(MAX(CI.DESCIUDAD)),'') AS REGION," & _
