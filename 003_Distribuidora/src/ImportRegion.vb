@@ -326,7 +326,7 @@ Public Class ImportRegion
             ' Uses file number 1 in Output mode, which creates or overwrites the file. The Finally
             ' block always closes number 1.
             FileOpen(1, TextBox3.Text, OpenMode.Output, OpenAccess.Write)
-
+            temp02 = ""
             For x = 0 To dtDescripcion.Rows.Count - 1
 
                 temp01 = dtDescripcion.Rows(x).Item("cdStore")

@@ -295,7 +295,7 @@ Public Class ImportStock
         ' form.
         dtDescripcion.Rows.Clear()
 
-        dtDescripcion = SentImport.CARGAR_ImportStock(Principal.EmpCodigo, FechaDesde, FechaHasta, condiciones)
+        dtDescripcion = SentImport.CARGAR_ImportStock(Principal.EmpCodigo, Fecha1.FechaCadena, Fecha2.FechaCadena, condiciones)
 
         If dtDescripcion.Rows.Count <= 0 Then
             Principal.Mensaje("No existe registros a exportar..Favor Verifique")

@@ -216,7 +216,7 @@ Public Class ImportVisit
         dtDescripcion.Rows.Clear()
         ' The call returns a new table that replaces dtDescripcion. The Clear above only empties
         ' the old one.
-        dtDescripcion = SentImport.CARGAR_ImportVisit(EmpCodigo, FechaDesde, FechaHasta, condiciones)
+        dtDescripcion = SentImport.CARGAR_ImportVisit(EmpCodigo, Fecha1.FechaCadena, Fecha2.FechaCadena, condiciones)
         If dtDescripcion.Rows.Count > 0 Then
             cmdExportar.Enabled = True
             cantidad_registros = dtDescripcion.Rows.Count

@@ -284,6 +284,8 @@ Public Class RegionUser
             ' The row with region "001" is exported as the top level. It gets TERRI, the fixed
             ' company name, and empty user, parent and user-status columns, and its code is
             ' written as NORTE. Every other row becomes a ZONE whose parent is NORTE.
+            temp04 = ""
+            temp11 = ""
             For fila = 0 To dtDescripcion.Rows.Count - 1
                 temp01 = dtDescripcion.Rows(fila).Item("CDREGION")
                 If temp01 = "001" Then
@@ -372,7 +374,8 @@ Public Class RegionUser
 
                 'escribimos
                 PrintLine(1, AUX)
-                temp02 = ""
+                temp04 = ""
+                temp11 = ""
             Next
 
         Catch ex As Exception

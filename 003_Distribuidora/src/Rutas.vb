@@ -312,7 +312,7 @@ Public Class Rutas
             ' File number 1 in Output mode creates or overwrites the file. The Finally closes that
             ' same number.
             FileOpen(1, TextBox3.Text, OpenMode.Output, OpenAccess.Write)
-
+            temp03 = ""
             For i As Long = 0 To dtDescripcion.Rows.Count - 1
                 temp01 = dtDescripcion.Rows(i).Item("CDROUTE")
                 temp02 = dtDescripcion.Rows(i).Item("NMROUTE")
@@ -337,7 +337,7 @@ Public Class Rutas
 
                 PrintLine(1, AUX)
 
-                temp02 = ""
+                temp03 = ""
             Next
         Catch ex As Exception
             MsgBox(ex.ToString)

@@ -304,7 +304,7 @@ Public Class Stock
                 temp06 = Int(temp04)
 
                 If temp05.Trim.Length > 2 Then
-                    temp05 = temp05.Substring(1, 2)
+                    temp05 = (temp05 & "0").Substring(2, 2)
                 Else
                     For J As Long = 1 To 2 - temp05.Trim.Length
                         temp05 = temp05 & "0"

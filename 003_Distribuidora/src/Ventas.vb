@@ -300,8 +300,10 @@ Public Class Ventas
                 temp08 = CType(dtDescripcion.Rows(A).Item("VENTANPS"), String)
                 temp09 = CType(dtDescripcion.Rows(A).Item("FECHAINICIO"), String)
                 temp10 = CType(dtDescripcion.Rows(A).Item("FECHAFIN"), String)
-                ' For a whole quantity this is "0", which the loop below pads to "00".
+                ' The quantity's fraction digits after the comma, at most two; for a whole quantity
+                ' none, which the loop below pads to "00".
                 temp11 = CDec(temp07) - Int(CDec(temp07))
+                temp11 = Mid((temp11 & ",").Split(",")(1), 1, 2)
                 ' Integer part of the quantity, padded on the left to 18 digits: 12 becomes
                 ' "000000000000000012".
                 temp12 = CType(Int(CDec(temp07)), String)
@@ -317,7 +319,7 @@ Public Class Ventas
                 ' Only the digits after the comma are kept, so this relies on the amount's text
                 ' using a comma as decimal separator; 0,25 becomes "25" here and "250000" after
                 ' the padding below.
-                If CDbl(temp13) > 0 Then
+                If InStr(temp13, ",") > 0 Then
                     ARREGLO = temp13.Split(",")
                     temp13 = ARREGLO(1)
                 End If
