@@ -33,7 +33,7 @@ Public Class ExportarArchivosTests
         Ejecutar(False, "INSERT INTO CLIENTES (CODCLIENTE, CODEMPRESA, NUMCLIENTE, APELLIDO, CLIENTEACTIVO, ESTADO, DIRECCION, BARRIO, CODTIPOCLIENTE, CODZONA, CODVENDEDOR) VALUES " & _
             "(1, 1, '7', 'ALMACEN SOL', 1, 1, 'AV 1', 'CENTRO', 1, 1, 2), (2, 1, '23', 'KIOSCO LUNA', 1, 0, '', NULL, 1, 1, 2), (3, 1, '30', 'DESPENSA MAR', 0, 1, 'CALLE 3', NULL, 1, 1, 3)")
         Ejecutar(False, "INSERT INTO VENTAS (CODVENTA, CODEMPRESA, CODCLIENTE, CODVENDEDOR, CODRUTA, FECHAVENTA, NUMVENTA, TOTALGRAVADA, TOTALEXENTA, TOTALDESCUENTO) VALUES " & _
-            "(1, 1, 1, 2, 1, @p0, '0001', 1000, 0, 0), (2, 1, 1, 2, 1, @p1, '0002', 500, 0, 0), (3, 1, 2, 2, 1, @p2, '0003', 300, 0, 10), (4, 1, 2, 3, 1, @p3, '0004', 200, 0, 0)", _
+            "(1, 1, 1, 2, 1, @p0, '00000000000000000001', 1000, 0, 0), (2, 1, 1, 2, 1, @p1, '00000000000000000002', 500, 0, 0), (3, 1, 2, 2, 1, @p2, '00000000000000000003', 300, 0, 10), (4, 1, 2, 3, 1, @p3, '00000000000000000004', 200, 0, 0)", _
             Dia("2026-03-05"), Dia("2026-03-12"), Dia("2026-03-20"), Dia("2026-04-02"))
         Ejecutar(False, "INSERT INTO VENTASDETALLE (CODVENTA, CODPRODUCTO, CANTIDADVENTA, PRECIOVENTANETO, PRECIOVENTABRUTO, [DESC]) VALUES " & _
             "(1, 1, 3, 1500, 1500, 0), (1, 2, 2.5, 100.1, 100.1, 0), (1, 3, 1, 10, 10, 100), (2, 1, 1, 500, 500, 0), (3, 2, 4, 75, 75, 0), (4, 1, 2, 100, 100, 0)")
@@ -75,7 +75,9 @@ Public Class ExportarArchivosTests
         Dim archivos() As String = IO.Directory.GetFiles(carpeta)
         Assert.Single(archivos)
         Assert.Matches(patron, IO.Path.GetFileName(archivos(0)))
-        Return IO.File.ReadAllLines(archivos(0), Text.Encoding.Default)
+        Dim lineas() As String = IO.File.ReadAllLines(archivos(0), Text.Encoding.Default)
+        IO.Directory.Delete(carpeta, True)
+        Return lineas
     End Function
 
     Private Shared Function Popup() As String
@@ -124,9 +126,9 @@ Public Class ExportarArchivosTests
         Destino(f.direccion, f.cmddireccion)
         f.Fecha1.Text = "01/03/2026"
         f.Fecha2.Text = "31/03/2026"
-        ' Order 103 (April 1) lies outside the dates.
-        Iguales({String.Join(T, "101", "005", "7", "005", "2026-3-4", "0", "1200", "2", "01", "APPRO", "0001", "AZUCAR", "2026-3-5", "1000", "7", "LIBER"), _
-                 String.Join(T, "102", "005", "23", "005", "2026-3-19", "10", "300", "1", "01", "APPRO", "0003", "AZUCAR", "2026-3-20", "290", "4", "LIBER")}, _
+        ' Order 103 (April 1) lies outside the dates. Invoice numbers fill their char(20) column.
+        Iguales({String.Join(T, "101", "005", "7", "005", "2026-3-4", "0", "1200", "2", "01", "APPRO", "00000000000000000001", "AZUCAR", "2026-3-5", "1000", "7", "LIBER"), _
+                 String.Join(T, "102", "005", "23", "005", "2026-3-19", "10", "300", "1", "01", "APPRO", "00000000000000000003", "AZUCAR", "2026-3-20", "290", "4", "LIBER")}, _
                 Exportar(f.cmdCargar, f.cmdExportar, "^ImportOrderInvoice_\d{14}\.txt$"))
     End Sub
 
@@ -137,9 +139,9 @@ Public Class ExportarArchivosTests
         Destino(f.direccion, f.cmddireccion)
         f.Fecha1.Text = "01/03/2026"
         f.Fecha2.Text = "31/03/2026"
-        Iguales({String.Join(T, "101", "12345", "1", "3", "10", "1500", "0001", "1", "7", "4500"), _
-                 String.Join(T, "101", "123456", "2", "3", "10", "1500", "0001", "2", "7", "4500"), _
-                 String.Join(T, "102", "123456", "1", "4", "0", "75", "0003", "1", "4", "300")}, _
+        Iguales({String.Join(T, "101", "12345", "1", "3", "10", "1500", "00000000000000000001", "1", "7", "4500"), _
+                 String.Join(T, "101", "123456", "2", "3", "10", "1500", "00000000000000000001", "2", "7", "4500"), _
+                 String.Join(T, "102", "123456", "1", "4", "0", "75", "00000000000000000003", "1", "4", "300")}, _
                 Exportar(f.cmdCargar, f.cmdExportar, "^ImportOrderItemInvoiceItem_\d{14}\.txt$"))
     End Sub
 
