@@ -448,7 +448,7 @@ Public Class Session
             If inTx Then Pg("SAVEPOINT tsql_stmt")
             Try
                 Using c As New NpgsqlCommand(sql, conn)
-                    c.Parameters.AddRange(ps.ToArray())
+                    c.Parameters.AddRange(ps.Select(Function(p) p.Clone()).ToArray())
                     Using rd = c.ExecuteReader()
                         handler(rd)
                     End Using
@@ -462,6 +462,15 @@ Public Class Session
                     retried = True
                     For Each p In ps
                         If p.NpgsqlDbType = NpgsqlTypes.NpgsqlDbType.Unknown Then p.NpgsqlDbType = NpgsqlTypes.NpgsqlDbType.Text
+                    Next
+                    Continue Do
+                End If
+                ' SQL Server reads '' as 0 for int and float types (not for numeric)
+                If ex.SqlState = "22P02" AndAlso ex.MessageText.EndsWith(": """"") AndAlso
+                   System.Text.RegularExpressions.Regex.IsMatch(ex.MessageText, "type (integer|smallint|bigint|double precision|real):") AndAlso
+                   ps.Exists(Function(p) "".Equals(p.Value)) Then
+                    For Each p In ps
+                        If "".Equals(p.Value) Then p.Value = "0"
                     Next
                     Continue Do
                 End If
