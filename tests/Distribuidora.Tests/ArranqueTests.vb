@@ -24,11 +24,8 @@ Public Class ArranqueTests
                                            Dim acceso As Acceso = f
                                            acceso.cboUsuario.Text = "ANA"
                                            acceso.txtPassword.Text = "otra"
-                                           Using m As New Mensajes
-                                               acceso.cmdAceptar.PerformClick()
-                                               Application.DoEvents()
-                                               mensajesAcceso.Add(Principal.Entrar & ":" & acceso.txtPassword.Text & String.Join("", m.Textos))
-                                           End Using
+                                           acceso.cmdAceptar.PerformClick()
+                                           mensajesAcceso.Add(Principal.Entrar & ":" & acceso.txtPassword.Text)
                                            acceso.txtPassword.Text = "clave"
                                            acceso.cmdAceptar.PerformClick()
                                        ElseIf TypeOf f Is MDIStock Then
@@ -40,11 +37,12 @@ Public Class ArranqueTests
         reloj.Start()
         Using m As New Mensajes
             Principal.Main()
+            Assert.Contains("Usuario o contraseña incorrectos.", m.Textos)
         End Using
         reloj.Dispose()
 
         Assert.Equal({"Acceso", "MDIStock"}, vistas.ToArray)
-        Assert.Equal({"0:Usuario o contraseña incorrectos."}, mensajesAcceso.ToArray)
+        Assert.Equal({"0:"}, mensajesAcceso.ToArray)
         Assert.Equal(1L, Principal.Entrar)
         Assert.Equal(7L, Principal.UsuCodigo)
         Assert.Equal(2, Principal.UsuNivel)
