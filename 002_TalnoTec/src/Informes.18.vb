@@ -88,9 +88,9 @@ Partial Public Class Informes
                 "DMD.CANTIDAD AS CANTIDAD, DMD.COSTOULTIMO AS COSTOULTIMO, ROUND(DMD.CANTIDAD * DMD.COSTOULTIMO, " & candecimales & ") AS TOTAL, ISNULL(DMD.COSTOPP,0) AS COSTOPPRECALCULADO, " & _
                 "ISNULL((SELECT FACTORVENTA FROM COTIZACION WHERE FECHAMOVIMIENTO = (SELECT  MAX(FECHAMOVIMIENTO) AS MAXIMO FROM COTIZACION WHERE CODEMPRESA = " & empCodigo & " AND CODMONEDA = P.CODMONEDA AND FECHAMOVIMIENTO <= DM.FECHAMOVIMIENTO)AND CODEMPRESA = " & empCodigo & " AND CODMONEDA = P.CODMONEDA), 0) AS ULTIMACOTIZACION" & _
                 " FROM OTDEVOLUCIONCABECERA DM INNER JOIN SUCURSAL S ON DM.CODSUCURSAL = S.CODSUCURSAL INNER JOIN TIPOCOMPROBANTE T ON DM.CODCOMPROBANTE = T.CODCOMPROBANTE" & _
-                " INNER JOIN MONEDA M ON DM.CODMONEDA = M.CODMONEDA INNER JOIN TIPOCOMPROBANTE TCOT ON DM.CODCOMPROBANTE = TCOT.CODCOMPROBANTE" & _
+                " INNER JOIN MONEDA M ON DM.CODMONEDA = M.CODMONEDA" & _
                 " INNER JOIN OTDEVOLUCIONDETALLE DMD ON DM.CODOTDEVOLUCION = DMD.CODOTDEVOLUCION INNER JOIN PRODUCTOS P ON DMD.CODPRODUCTO = P.CODPRODUCTO" & _
-                " INNER JOIN OTPEDIDOCABECERA PC ON DM.CODOTPEDIDO = PC.CODOTPEDIDO WHERE DM.CODEMPRESA = " & empCodigo & " " & condiciones & "ORDER BY NUMSUCURSAL, NUMCOMPROBANTE, DM.FECHAMOVIMIENTO, NUMERO"
+                " INNER JOIN OTPEDIDOCABECERA PC ON DM.CODOTPEDIDO = PC.CODOTPEDIDO INNER JOIN TIPOCOMPROBANTE TCOT ON PC.CODCOMPROBANTE = TCOT.CODCOMPROBANTE WHERE DM.CODEMPRESA = " & empCodigo & " " & condiciones & "ORDER BY NUMSUCURSAL, NUMCOMPROBANTE, DM.FECHAMOVIMIENTO, NUMERO"
 
         Try
 
@@ -191,7 +191,7 @@ Partial Public Class Informes
                 row("Campo6") = dr("MONEDA")
                 row("Campo9") = dr("NUMMONEDA")
                 row("Numero4") = dr("COTIZACION")
-                row("Campo7") = dr("DESCRIPCION")
+                row("Campo7") = dr("CODIGO")
                 row("Campo8") = dr("DESCRIPCION")
                 row("Numero5") = dr("CANTIDAD")
                 row("Numero6") = dr("COSTOULTIMO")
@@ -266,7 +266,7 @@ Partial Public Class Informes
                 row("Campo6") = dr("MONEDA")
                 row("Campo9") = dr("NUMMONEDA")
                 row("Numero4") = dr("COTIZACION")
-                row("Campo7") = dr("DESCRIPCION")
+                row("Campo7") = dr("CODIGO")
                 row("Campo8") = dr("DESCRIPCION")
                 row("Numero5") = dr("CANTIDAD")
                 row("Numero6") = dr("COSTOULTIMO")

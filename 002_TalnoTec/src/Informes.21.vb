@@ -65,7 +65,7 @@ Partial Public Class Informes
               " INNER JOIN TIPOCOMPROBANTE T ON I.CODCOMPROBANTE = T.CODCOMPROBANTE " & _
               " WHERE I.CODEMPRESA = " & Me.empCodigo & _
               " AND I.ESTADO = 0 " & condiciones & _
-              "  ORDER BY S.NUMSUCURSAL, I.TIPOINVENTARIO, T.NUMTIPOCOMPRO, FECHAINVENTARIO, I.NUMINVENTARIO, CODIGO "
+              "  ORDER BY S.NUMSUCURSAL, I.TIPOINVENTARIO, T.NUMTIPOCOMPRO, I.FECHAINVENTARIO, I.NUMINVENTARIO, CODIGO "
 
         Try
             ds.ReadXml(direccion)
