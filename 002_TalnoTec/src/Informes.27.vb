@@ -89,9 +89,9 @@ Partial Public Class Informes
                     row("Numero11") = row("Numero2") - row("Numero4")
                     row("Numero12") = Math.Round(dr("UTILIDAD") / CotizacionMonedaInf, canDecimales)
                     row("Numero13") = dr("PORCENUTILI")
-                    TotalCant = dr("TOTALCANTDEVO")
-                    TotalPrecio = dr("TOTALPRECIODEVO")
-                    TotalCosto = dr("TOTALCOSTODEVO")
+                    TotalCant = TotalCant + dr("TOTALCANTDEVO")
+                    TotalPrecio = TotalPrecio + dr("TOTALPRECIODEVO")
+                    TotalCosto = TotalCosto + dr("TOTALCOSTODEVO")
                     ds.Tables("Detalle").Rows.Add(row)
                 End While
                 row = ds.Tables("Cabecera").NewRow()

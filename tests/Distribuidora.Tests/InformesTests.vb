@@ -11,7 +11,7 @@ Public Class InformesTests
     ''' <summary>Company 1 and the catalog rows the reports join.</summary>
     Private Shared Sub Base()
         Empresa("AUDITORIATABLAS", "MODULOUSUARIO", "MODULOS", "SISTEMAS", "USUARIO", "INVENTARIODETALLE", "INVENTARIO", "VENTASDETALLE", "VENTAS", _
-                "COMPRASDETALLE", "COMPRAS", "OTPROBLEMADETALLE", "OTCABECERA", "OTTECNICO", "OTPEDIDODETALLE", "OTPEDIDOCABECERA", "OTDEVOLUCIONDETALLE", _
+                "COMPRASDETALLE", "COMPRAS", "DEVOLUCIONDETALLE", "DEVOLUCION", "OTPROBLEMADETALLE", "OTCABECERA", "OTTECNICO", "OTPEDIDODETALLE", "OTPEDIDOCABECERA", "OTDEVOLUCIONDETALLE", _
                 "OTDEVOLUCIONCABECERA", "TRANSFERENCIASDETALLE", "TRANFERENCIA", "PRODUCTOS", "COTIZACION", "MONEDA", "TIPOCOMPROBANTE", "SUCURSAL", _
                 "CLIENTES", "VENDEDOR", "PROVEEDOR")
         E("INSERT INTO MONEDA (CODMONEDA, CODEMPRESA, NUMMONEDA, DESMONEDA, SIMBOLO, DECIMALES, PRIORIDAD) VALUES (1, 1, '1', 'GUARANIES', 'Gs', 0, 1), (2, 1, '2', 'DOLARES', 'US$', 1, 0), (3, 1, '10', 'EUROS', 'E', 1, 0)")
@@ -151,6 +151,25 @@ Public Class InformesTests
             Assert.Equal({90D, 10D, 648000D, 72000D}, {Det(ds, "Numero4"), Det(ds, "Numero5"), Det(ds, "Numero6"), Det(ds, "Numero7")})
             ds = inf.InfMovimientoVenta(2, "DOLARES", "7200", 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", 1)
             Assert.Equal({90D, 10D}, {Det(ds, "Numero6"), Det(ds, "Numero7")})
+            Assert.Empty(m.Textos)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Estadistico_de_ventas_suma_en_la_cabecera_las_devoluciones_de_todos_los_productos()
+        Base()
+        E("INSERT INTO VENTAS (CODVENTA, CODEMPRESA, CODCLIENTE, CODCOMPROBANTE, CODMONEDA, CODSUCURSAL, CODVENDEDOR, COTIZACION1, COTIZACION2, ESTADO, FECHAVENTA, NUMVENTA) VALUES (1, 1, 1, 1, 1, 1, 1, 1, 1, 0, '20240320', '100')")
+        E("INSERT INTO VENTASDETALLE (CODVENTA, CODPRODUCTO, CANTIDADVENTA, PRECIOVENTANETO, COSTOULTIMO) VALUES (1, 1, 5, 100, 60), (1, 2, 3, 200, 150)")
+        E("INSERT INTO DEVOLUCION (CODDEVOLUCION, CODEMPRESA, CODCLIENTE, CODMONEDA, CODSUCURSAL, CODVENTA, COTIZACION1, FECHADEVOLUCION, NUMDEVOLUCION) VALUES (1, 1, 1, 1, 1, 1, 1, '20240321', '7')")
+        E("INSERT INTO DEVOLUCIONDETALLE (CODDEVOLUCION, CODPRODUCTO, CANTIDADDEVUELTA, COSTOULTIMO, PRECIONETO) VALUES (1, 1, 1, 60, 100), (1, 2, 2, 150, 200)")
+        Using m As New Mensajes
+            Dim ds = Nuevo().InfEstadisticoVentas(1, "DISTRIBUIDORA", "01/03/2024", "31/03/2024", "", "", "", "", "", "", "", "", "", "", "GUARANIES", 1D, _
+                                                  "", "", "", "", "", "", "", "", "", "", 0, 9, ", CODIGOBARRA", " ASC", "CODIGO", 0, "", "")
+            Assert.Equal(New Object() {"111", "222"}, Col(ds, "Campo7"))
+            Assert.Equal(New Object() {500D, 600D}, Col(ds, "Numero2"))
+            Assert.Equal(New Object() {1D, 2D}, Col(ds, "Numero5"))
+            Dim c = ds.Tables("Cabecera").Rows(0)
+            Assert.Equal({3D, 500D, 360D}, {c("Numero1"), c("Numero2"), c("Numero3")})
             Assert.Empty(m.Textos)
         End Using
     End Sub
