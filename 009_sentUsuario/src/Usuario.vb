@@ -260,9 +260,10 @@ Public Class Usuario
         sql = ""
         sql = "SELECT DISTINCT DESUSUARIO AS Descripcion, RTRIM(PASSUSUARIO) AS PASSWORD, " & _
            "NIVELCUENTA AS NIVEL " & _
-            "FROM USUARIO  GROUP BY DESUSUARIO, PASSUSUARIO, NIVELCUENTA ORDER BY DESUSUARIO "
+            "FROM USUARIO WHERE CODEMPRESA = @CODEMPRESA GROUP BY DESUSUARIO, PASSUSUARIO, NIVELCUENTA ORDER BY DESUSUARIO "
         Try
             cmd = New SqlCommand(sql, cnn)
+            cmd.Parameters.AddWithValue("@CODEMPRESA", Codigo_De_Empresa)
             dr = cmd.ExecuteReader()
             Return dr
 
