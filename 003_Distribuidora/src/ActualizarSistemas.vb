@@ -975,11 +975,11 @@ Public Class ActualizarSistemas
         End If
         If d = 4 And CheckBox5.Checked Then
             armar_condiciones()
-            dtDescripcion = SentImport.CARGAR_ImportStock(Principal.EmpCodigo, FechaDesde, FechaHasta, condiciones)
+            dtDescripcion = SentImport.CARGAR_ImportStock(Principal.EmpCodigo, Me.Fecha1.FechaCadena, Me.Fecha2.FechaCadena, condiciones)
         End If
         If d = 5 And CheckBox6.Checked Then
             armar_condiciones()
-            dtDescripcion = SentImport.CARGAR_ImportVisit(Principal.EmpCodigo, FechaDesde, FechaHasta, condiciones)
+            dtDescripcion = SentImport.CARGAR_ImportVisit(Principal.EmpCodigo, Me.Fecha1.FechaCadena, Me.Fecha2.FechaCadena, condiciones)
         End If
         If d = 3 And CheckBox7.Checked Then
             armar_condiciones()
