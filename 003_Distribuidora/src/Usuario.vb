@@ -779,6 +779,7 @@ Public Class Usuario
     Public Sub Modificar()
         Try
             TextBox2.Focus()
+            EstadoModificacion = False
 
             DeshabilitarBotones()
             cmdGrabar.Text = "&Grabar Mod."
@@ -807,7 +808,7 @@ Public Class Usuario
             End If
             If cmdGrabar.Text = "&Grabar Mod." Or cmdGrabar.Text = "&Grabar Mod.." Then
                 Dim Result As Boolean
-                Result = sentUsuario.Modificar(TextBox1.Text.Trim, EmpCodigo, TextBox2.Text.Trim, TextBox3.Text, comboNivel.SelectedIndex + 1, UsuCodigo)
+                Result = sentUsuario.Modificar(TextBox1.Text.Trim, EmpCodigo, TextBox2.Text.Trim, If(EstadoModificacion, TextBox3.Text, TextBox7.Text), comboNivel.SelectedIndex + 1, UsuCodigo)
                 If Result Then
                     Mensaje("Registro Modificado")
                 Else
