@@ -5,14 +5,14 @@
 ''' </summary>
 Public Class UsuarioTests
 
-    ''' <summary>Company 1, no users but ADMIN (1234, level 1) and PEDRO (abc, level 2); the login's globals.</summary>
+    ''' <summary>Company 1, no users but ADMIN (1234, level 1) and PEDRO (ABC, level 2); the login's globals.</summary>
     Private Sub Datos(Optional ByVal nivel As Integer = 1)
         Ayuda.Empresa("MODULOUSUARIO", "MODULOS", "SISTEMAS", "USUARIO")
         Principal.NumSistemas = 10
         Principal.UsuCodigo = 1
         Principal.UsuNivel = nivel
         Ejecutar(False, "INSERT INTO USUARIO (CODUSUARIO, CODEMPRESA, DESUSUARIO, PASSUSUARIO, NIVELCUENTA) VALUES " & _
-            "(1, 1, 'ADMIN', '1234', 1), (2, 1, 'PEDRO', 'abc', 2)")
+            "(1, 1, 'ADMIN', '1234', 1), (2, 1, 'PEDRO', 'ABC', 2)")
     End Sub
 
     Private Function Abrir() As Usuario
@@ -47,16 +47,16 @@ Public Class UsuarioTests
         Dim f As Usuario = Abrir()
         f.cmdNuevo.PerformClick()
         f.TextBox2.Text = "MARIA"
-        Escribir(f.TextBox3, "clave", f.TextBox4)
-        Escribir(f.TextBox4, "clavo", f.comboNivel)
+        Escribir(f.TextBox3, "CLAVE", f.TextBox4)
+        Escribir(f.TextBox4, "CLAVO", f.comboNivel)
         Assert.Equal("La contraseña ingresada no es igual, vuelva a introducirla", Popup())
         Assert.Equal("", f.TextBox3.Text)
-        Escribir(f.TextBox3, "clave", f.TextBox4)
-        Escribir(f.TextBox4, "clave", f.comboNivel)
+        Escribir(f.TextBox3, "CLAVE", f.TextBox4)
+        Escribir(f.TextBox4, "CLAVE", f.comboNivel)
         f.comboNivel.SelectedIndex = 2
         f.cmdGrabar.PerformClick()
         Assert.Equal("Registro guardado correctamente", Popup())
-        Assert.Equal("MARIA|clave|3", Fila(3))
+        Assert.Equal("MARIA|CLAVE|3", Fila(3))
         Assert.Equal("1", CStr(Tabla(False, "SELECT USUGRA FROM USUARIO WHERE CODUSUARIO = 3").Rows(0)(0)))
         Assert.Equal("3", f.TextBox1.Text)
         Assert.Equal("MARIA", f.TextBox2.Text)
@@ -75,26 +75,26 @@ Public Class UsuarioTests
         f.comboNivel.SelectedIndex = 2
         f.cmdGrabar.PerformClick()
         Assert.Equal("Registro Modificado", Popup())
-        Assert.Equal("PEDRO P|abc|3", Fila(2))
+        Assert.Equal("PEDRO P|ABC|3", Fila(2))
         ' A wrong current password is refused; the right one lets the new one in.
         f.cmdModificar.PerformClick()
         f.TextBox3.Focus()
         Assert.Equal("Ingrese su contraseña actual, para luego poder modificarla", Popup())
-        Escribir(f.TextBox3, "xyz", f.TextBox4)
+        Escribir(f.TextBox3, "XYZ", f.TextBox4)
         Assert.Equal("La contraseña ingresada no es correcta", Popup())
-        Escribir(f.TextBox3, "abc", f.TextBox4)
+        Escribir(f.TextBox3, "ABC", f.TextBox4)
         Assert.Equal("Ingrese ahora su nueva contraseña", Popup())
-        Escribir(f.TextBox3, "nueva", f.TextBox4)
-        Escribir(f.TextBox4, "nueva", f.comboNivel)
+        Escribir(f.TextBox3, "NUEVA", f.TextBox4)
+        Escribir(f.TextBox4, "NUEVA", f.comboNivel)
         f.cmdGrabar.PerformClick()
         Assert.Equal("Registro Modificado", Popup())
-        Assert.Equal("PEDRO P|nueva|3", Fila(2))
+        Assert.Equal("PEDRO P|NUEVA|3", Fila(2))
         ' The next user's change asks for that user's current password again.
         f.cmdPrimero.PerformClick()
         Assert.Equal("ADMIN", f.TextBox2.Text)
         f.cmdModificar.PerformClick()
         f.TextBox3.Focus()
-        Escribir(f.TextBox3, "nueva", f.TextBox4)
+        Escribir(f.TextBox3, "NUEVA", f.TextBox4)
         Assert.Equal("La contraseña ingresada no es correcta", Popup())
         f.cmdCancelar.PerformClick()
         Assert.Equal("ADMIN|1234|1", Fila(1))
@@ -113,7 +113,7 @@ Public Class UsuarioTests
                                          End Sub)
             f.cmdEliminar.PerformClick()
         End Using
-        Assert.Equal("PEDRO|abc|2", Fila(2))
+        Assert.Equal("PEDRO|ABC|2", Fila(2))
         Using New Ventana("frmMensaje", Sub(v) CType(v, frmMensaje).cmdSi.PerformClick())
             f.cmdEliminar.PerformClick()
         End Using
@@ -189,7 +189,7 @@ Public Class UsuarioTests
     End Sub
 
     <Theory>
-    <InlineData(1, "abc")>
+    <InlineData(1, "ABC")>
     <InlineData(3, "")>
     Public Sub Contrasena_SeMuestraSoloAlNivel1(ByVal nivel As Integer, ByVal esperado As String)
         Datos(nivel)
