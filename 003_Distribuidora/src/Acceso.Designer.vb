@@ -40,6 +40,7 @@ Partial Class Acceso
         '
         Me.txtPassword.Location = New System.Drawing.Point(104, 48)
         Me.txtPassword.PasswordChar = Global.Microsoft.VisualBasic.ChrW(42)
+        Me.txtPassword.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
         Me.txtPassword.Size = New System.Drawing.Size(176, 20)
         Me.txtPassword.TabIndex = 1
         '
