@@ -26,7 +26,7 @@ Public Class ArranqueTests
                                            acceso.txtPassword.Text = "otra"
                                            acceso.cmdAceptar.PerformClick()
                                            mensajesAcceso.Add(Principal.Entrar & ":" & acceso.txtPassword.Text)
-                                           acceso.txtPassword.Text = "clave"
+                                           acceso.txtPassword.Text = "CLAVE"
                                            acceso.cmdAceptar.PerformClick()
                                        ElseIf TypeOf f Is MDIStock Then
                                            vistas.Add(f.Name)
