@@ -17,22 +17,24 @@ Public Class ArranqueTests
         Dim mensajesAcceso As New List(Of String)
         Dim reloj As New Timer With {.Interval = 100}
         AddHandler reloj.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If vistas.Contains(f.Name) Then Continue For
-                                       If TypeOf f Is Acceso Then
-                                           vistas.Add(f.Name)
-                                           Dim acceso As Acceso = f
+                                   reloj.Stop()
+                                   Try
+                                       Dim acceso As Acceso = Application.OpenForms.OfType(Of Acceso)().FirstOrDefault(Function(f) f.Visible)
+                                       If acceso IsNot Nothing AndAlso Not vistas.Contains("Acceso") Then
+                                           vistas.Add("Acceso")
                                            acceso.cboUsuario.Text = "ANA"
                                            acceso.txtPassword.Text = "otra"
                                            acceso.cmdAceptar.PerformClick()
                                            mensajesAcceso.Add(Principal.Entrar & ":" & acceso.txtPassword.Text)
                                            acceso.txtPassword.Text = "CLAVE"
                                            acceso.cmdAceptar.PerformClick()
-                                       ElseIf TypeOf f Is MDIStock Then
-                                           vistas.Add(f.Name)
-                                           f.Close()
+                                       ElseIf Principal.Entrar = 1 AndAlso Principal.MDI.Visible AndAlso Not vistas.Contains("MDIStock") Then
+                                           vistas.Add("MDIStock")
+                                           Principal.MDI.DialogResult = DialogResult.Cancel
                                        End If
-                                   Next
+                                   Finally
+                                       reloj.Start()
+                                   End Try
                                End Sub
         reloj.Start()
         Using m As New Mensajes
