@@ -57,7 +57,7 @@ Public Class ExportarArchivosTests
         carpeta = IO.Path.Combine(IO.Path.GetTempPath, "exportar-" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(carpeta)
         dialogo.SelectedPath = carpeta
-        Using New Dialogo("DialogForm", Sub(f) f.DialogResult = DialogResult.OK)
+        Using New Ventana("DialogForm", Sub(f) f.DialogResult = DialogResult.OK)
             boton.PerformClick()
         End Using
     End Sub
@@ -295,7 +295,7 @@ Public Class ExportarArchivosTests
     Public Sub Asterisco_busca_y_devuelve_la_ruta_elegida()
         Datos()
         Dim f As Rutas = Abrir(Of Rutas)(Function(m) m.mnuRutas)
-        Using New Dialogo("BuscadoresGrilla", Sub(b)
+        Using New Ventana("BuscadoresGrilla", Sub(b)
                                                    Dim g As BuscadoresGrilla = DirectCast(b, BuscadoresGrilla)
                                                    g.txtBuscar.Text = "su"
                                                    g.cmdAceptar.PerformClick()
@@ -330,33 +330,5 @@ Public Class ExportarArchivosTests
     Private Shared Sub Salir(ByVal caja As Control)
         GetType(Control).GetMethod("OnValidated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(caja, {EventArgs.Empty})
     End Sub
-
-    ''' <summary>While it lives, answers once each modal window whose type name is nombre.</summary>
-    Private Class Dialogo
-        Implements IDisposable
-        Private ReadOnly nombre As String
-        Private ReadOnly accion As Action(Of Form)
-        Private ReadOnly vistos As New List(Of Form)
-        Private WithEvents reloj As New Timer With {.Interval = 50}
-
-        Public Sub New(ByVal nombre As String, ByVal accion As Action(Of Form))
-            Me.nombre = nombre
-            Me.accion = accion
-            reloj.Start()
-        End Sub
-
-        Private Sub reloj_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles reloj.Tick
-            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                If f.GetType.Name = nombre AndAlso f.Visible AndAlso Not vistos.Contains(f) Then
-                    vistos.Add(f)
-                    accion(f)
-                End If
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            reloj.Dispose()
-        End Sub
-    End Class
 
 End Class
