@@ -109,7 +109,8 @@ Public Class Funcion
         Dim cnn As SqlConnection = ser.Abrir()
         Try
             Dim cmd As New SqlCommand("INSERT INTO SISTEMAS(CODSISTEMAS, CODEMPRESA, NUMSISTEMAS, DESSISTEMAS, USUARIO, FECGRA) " & _
-                "VALUES (" & MaximoMas1("CODSISTEMAS", "SISTEMAS", cnn) & ", @empresa, @numero, @descripcion, @usuario, GETDATE())", cnn)
+                "VALUES (@codigo, @empresa, @numero, @descripcion, @usuario, GETDATE())", cnn)
+            cmd.Parameters.AddWithValue("@codigo", MaximoMas1("CODSISTEMAS", "SISTEMAS", cnn))
             cmd.Parameters.AddWithValue("@empresa", empresa)
             cmd.Parameters.AddWithValue("@numero", If(codigo, ""))
             cmd.Parameters.AddWithValue("@descripcion", If(descripcion, ""))

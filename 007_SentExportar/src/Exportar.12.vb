@@ -537,15 +537,15 @@ Partial Public Class Exportar
            " inner join CLIENTES C  on C.CODCLIENTE=VT.CODCLIENTE" & _
            " inner join VENDEDOR V  on V.CODVENDEDOR=VT.CODVENDEDOR" & _
            " WHERE V.CODEMPRESA = 1 and CODFAMILIA=2 " & _
-           " AND VT.FECHAVENTA='" & Now.AddDays(-1).ToShortDateString & "' " & _
+           " AND VT.FECHAVENTA = @FECHAVENTA " & _
            " group by VT.CODVENTA, VT.NUMVENTA, VD.CODPRODUCTO, VD.[DESC] "
 
-            cmd1.Connection = sqlc1
-            cmd1.CommandText = sql1
-            cmd1.CommandTimeout = 300000
+            Dim cmdVentas As New SqlClient.SqlCommand(sql1, sqlc1)
+            cmdVentas.CommandTimeout = 300000
+            cmdVentas.Parameters.AddWithValue("@FECHAVENTA", Today.AddDays(-1))
 
             dtDatos = New DataTable
-            da1 = New SqlClient.SqlDataAdapter(cmd1)
+            da1 = New SqlClient.SqlDataAdapter(cmdVentas)
             da1.Fill(dtDatos)
 
             For i As Integer = 0 To dtDatos.Rows.Count - 1

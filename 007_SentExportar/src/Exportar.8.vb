@@ -465,15 +465,16 @@ Partial Public Class Exportar
                         " left outer join TIPOLISTA TL on CL.CODLISTA = TL.CODLISTA " & vbNewLine & _
                         " left outer join (select CODPRODUCTO, CODLISTA, max(PRECIOVENTA) as PRECIOVENTA from PRECIO " & vbNewLine & _
                         "               group by CODPRODUCTO, CODLISTA) PR on PR.CODPRODUCTO = PD.CODPRODUCTO and PR.CODLISTA = CL.CODLISTA " & vbNewLine & _
-                        " where S.CODEMPRESA = " & codEmpresa & condicionFecha & condicionSucursal & vbNewLine & _
-                        " and (S.CODSUCURSAL = " & codSucursal & " or S.CODSUCURSAL in(select CODSUCURSAL from SUCURSAL where CODSUCURSALPERTENECE = " & codSucursal & ")) " & vbNewLine & _
+                        " where S.CODEMPRESA = @CODEMPRESA" & condicionFecha & condicionSucursal & vbNewLine & _
+                        " and (S.CODSUCURSAL = @CODSUCURSAL or S.CODSUCURSAL in(select CODSUCURSAL from SUCURSAL where CODSUCURSALPERTENECE = @CODSUCURSAL)) " & vbNewLine & _
                         " and VE.CODESCALA in(select CODESCALA from ESCALATARJETAS where NUMESCALA = '1') " & vbNewLine & _
                         " AND  P.CODPROVEEDOR in (select CODPROVEEDOR from PROVEEDOR where NUMPROVEEDOR = '80009641-0')  " & vbNewLine & _
                         " group by PE.CODPEDIDO, PD.CODPRODUCTO " & vbNewLine
-                cmd1.Connection = Me.sqlc1
-                cmd1.CommandText = sql1
-                cmd1.CommandTimeout = 300000
-                da1 = New SqlClient.SqlDataAdapter(cmd1)
+                Dim cmdPedidos As New SqlClient.SqlCommand(sql1, Me.sqlc1)
+                cmdPedidos.CommandTimeout = 300000
+                cmdPedidos.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
+                cmdPedidos.Parameters.AddWithValue("@CODSUCURSAL", codSucursal)
+                da1 = New SqlClient.SqlDataAdapter(cmdPedidos)
                 da1.Fill(dtDetalle)
 
                 For v_dc As Integer = 0 To dtDetalle.Rows.Count - 1
