@@ -110,6 +110,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
 
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
