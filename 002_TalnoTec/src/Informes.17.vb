@@ -43,16 +43,16 @@ Partial Public Class Informes
 
             ds.ReadXml(direccion)
 
-            ser.Abrir(sqlc) 'CERRAR ABRIR CONFIGURACION 
-            ser.Abrir(sqlc2) 'CERRAR ABRIR CONFIGURACION 
-
-            cmd.Connection = sqlc
-            cmd.CommandText = sql
-
-            cmd2.Connection = sqlc2
-
-            dr = cmd.ExecuteReader
             Try
+                ser.Abrir(sqlc) 'CERRAR ABRIR CONFIGURACION 
+                ser.Abrir(sqlc2) 'CERRAR ABRIR CONFIGURACION 
+
+                cmd.Connection = sqlc
+                cmd.CommandText = sql
+
+                cmd2.Connection = sqlc2
+
+                dr = cmd.ExecuteReader
                 While dr.Read
 
                     row = ds.Tables("Detalle").NewRow
@@ -93,7 +93,7 @@ Partial Public Class Informes
                         End If
                     End If
                     ' si mostrar detalle es true se muestran los productos
-                    If mostrarDetalle And desCodigo <> dr("CODIGO") Or numTransferencia <> dr("NUMERO") Then
+                    If mostrarDetalle And (desCodigo <> dr("CODIGO") Or numTransferencia <> dr("NUMERO")) Then
 
 
                         'SELECT PARA MOSTRAR LOS TRANSFERENCIASDETALLERANGOS
@@ -131,7 +131,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
                             Finally
-                                dr2.Close()
+                                If dr2 IsNot Nothing Then dr2.Close()
                             End Try
 
                             'SELECT PARA MOSTRAR LOS TRANSFERENCIASUBDETALLEequiposstock
@@ -171,7 +171,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
                             Finally
-                                dr2.Close()
+                                If dr2 IsNot Nothing Then dr2.Close()
                             End Try
 
                             'SELECT PARA MOSTRAR LOS TRANSFERENCIASUBDETALLESIMCCARDSTOCK
@@ -209,7 +209,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
                             Finally
-                                dr2.Close()
+                                If dr2 IsNot Nothing Then dr2.Close()
                             End Try
                         Else
                             row.Item("Campo12") = "0"
