@@ -222,11 +222,11 @@ Partial Public Class Informes
                     End If
                 Else
                     If (tipocosto = 1) Then
-                        row.Item("Numero2") = Math.Round(dr.Item("COSTOPROMEDIOINFORME") / cotizacion, canDecimales)
-                        row.Item("Numero3") = Math.Round(dr.Item("TOTALCOSTOPROMEDIOINFORME") / cotizacion, canDecimales)
+                        row.Item("Numero2") = Math.Round(If(IsDBNull(dr.Item("COSTOPROMEDIOINFORME")), 0, dr.Item("COSTOPROMEDIOINFORME")) / cotizacion, canDecimales)
+                        row.Item("Numero3") = Math.Round(If(IsDBNull(dr.Item("TOTALCOSTOPROMEDIOINFORME")), 0, dr.Item("TOTALCOSTOPROMEDIOINFORME")) / cotizacion, canDecimales)
                     Else
-                        row.Item("Numero2") = Math.Round(dr.Item("ULTIMOCOSTOINFORME") / cotizacion, canDecimales)
-                        row.Item("Numero3") = Math.Round(dr.Item("TOTALULTIMOCOSTOINFORME") / cotizacion, canDecimales)
+                        row.Item("Numero2") = Math.Round(If(IsDBNull(dr.Item("ULTIMOCOSTOINFORME")), 0, dr.Item("ULTIMOCOSTOINFORME")) / cotizacion, canDecimales)
+                        row.Item("Numero3") = Math.Round(If(IsDBNull(dr.Item("TOTALULTIMOCOSTOINFORME")), 0, dr.Item("TOTALULTIMOCOSTOINFORME")) / cotizacion, canDecimales)
                     End If
 
                 End If
