@@ -314,6 +314,8 @@ Partial Public Class Informes
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
+            ser.Cerrar(sqlc)
+            ser.Cerrar(conexion)
         End Try
         Return ds
     End Function
