@@ -45,14 +45,14 @@ Partial Public Class Informes
             ' lookups below return Nothing.
             ds.ReadXml(direccion)
             ser.Abrir(sqlc)
-            cmd.Connection = sqlc
-            cmd.CommandText = sql
-            cmd.Parameters.Clear()
-            ' A Nothing date is sent as an empty string.
-            cmd.Parameters.AddWithValue("@fecha1", If(fecha1, ""))
-            cmd.Parameters.AddWithValue("@fecha2", If(fecha2, ""))
-            dr = cmd.ExecuteReader()
             Try
+                cmd.Connection = sqlc
+                cmd.CommandText = sql
+                cmd.Parameters.Clear()
+                ' A Nothing date is sent as an empty string.
+                cmd.Parameters.AddWithValue("@fecha1", If(fecha1, ""))
+                cmd.Parameters.AddWithValue("@fecha2", If(fecha2, ""))
+                dr = cmd.ExecuteReader()
                 While dr.Read
                     row = ds.Tables("Detalle").NewRow
                     Dim pr As String = dr("CDPRODUCT")
