@@ -209,6 +209,7 @@ Partial Public Class Informes
                 row("Campo6") = total
                 ds.Tables("Cabecera").Rows.Add(row)
             Catch ex As Exception
+                MsgBox(ex.ToString())
             Finally
                 dr.Close()
                 sqlc.Close()
@@ -216,6 +217,8 @@ Partial Public Class Informes
             End Try
 
         Finally
+            ser.Cerrar(sqlc)
+            sqlc2.Close()
         End Try
         Return ds
     End Function
