@@ -63,7 +63,7 @@ Partial Public Class Informes
                    " INNER JOIN PROVEEDOR PRO ON C.CODPROVEEDOR = PRO.CODPROVEEDOR " & _
                    " INNER JOIN PRODUCTOS P ON CD.CODPRODUCTO = P.CODPRODUCTO " & _
                    " WHERE P.CODEMPRESA = " & empCodigo & " " & condiciones & _
-                   " ORDER BY NUMSUCURSALORDEN, NUMTIPOCOMPROORDEN, NROCOMPROBANTE, P.CODIGOBARRA "
+                   " ORDER BY NUMSUCURSALORDEN, NUMTIPOCOMPROORDEN, NROCOMPROBANTEORDEN, P.CODIGOBARRA "
 
         Try
             ds.ReadXml(direccion)
@@ -291,8 +291,8 @@ Partial Public Class Informes
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-
-
+            ser.Cerrar(sqlc)
+            ser.Cerrar(sqlc2)
         End Try
         Return ds
     End Function
