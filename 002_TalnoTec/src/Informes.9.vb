@@ -62,6 +62,7 @@ Partial Public Class Informes
             row.Item("Campo29") = cotizacion
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As SqlException
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -171,6 +172,7 @@ Partial Public Class Informes
             MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
+            ser.Cerrar(conexion_detalle)
         End Try
         Return ds
     End Function
@@ -239,11 +241,12 @@ Partial Public Class Informes
                 row.Item("Campo1") = empDescripcion
                 ds.Tables("Cabecera").Rows.Add(row)
             Catch
+                Throw
             Finally
                 ser.Cerrar(sqlc)
             End Try
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
         Return ds
     End Function
