@@ -445,6 +445,7 @@ Partial Public Class Informes
             End While
             row = ds.Tables("Cabecera").NewRow
             row("Campo1") = Me.empDescripcion
+            row("Campo2") = nombre_listado
             ds.Tables("Cabecera").Rows.Add(Me.row)
         Catch ex As Exception
             MsgBox(ex.ToString)
