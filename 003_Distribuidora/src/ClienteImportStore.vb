@@ -245,17 +245,18 @@ Public Class ClienteImportStore
             End If
         End If
 
-        cmdCargar.Enabled = True
+        cmdCargar.Enabled = TextBox3.Text.Trim.Length > 0
 
     End Sub
 
     Private Sub cmdCargar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCargar.Click
 
-        ' Tests the dialog's selected folder, not the text in TextBox3.
-        If direccion.SelectedPath <> "" Then
+        ' Tests the destination path in TextBox3.
+        If TextBox3.Text.Trim <> "" Then
             If validaciones() Then
                 armar_condiciones()
                 cargar_tabla()
+                If cmdExportar.Enabled Then asistente(3)
             End If
         Else
             Mensaje("Por Favor Seleccione una dirección de destino para el archivo")
@@ -263,7 +264,6 @@ Public Class ClienteImportStore
             Exit Sub
         End If
 
-        asistente(3)
     End Sub
     ''' <summary>
     ''' An empty result resets the whole form via Limpiar.
@@ -345,6 +345,7 @@ Public Class ClienteImportStore
         Catch exc As Exception
             MsgBox(exc.ToString)
             Mensaje("Dirección No Válida")
+            Exit Sub
         Finally
             ' Releasing file number 1 here lets the next export reopen it even after a write
             ' error.
