@@ -3,8 +3,8 @@ Public Class DetalleSistema
     Private vNombre As String
     Private vUbicacion As String
     ''' <summary>
-    ''' Holds every DetalleSistema ever constructed; it is private, and nothing here removes
-    ''' entries.
+    ''' Holds weak references to constructed DetalleSistema instances; it is private, and entries
+    ''' for collected instances are removed on construction.
     ''' </summary>
     Private Shared dm As ArrayList
     Public Sub New()
@@ -12,7 +12,12 @@ Public Class DetalleSistema
         If dm Is Nothing Then
             dm = New ArrayList
         End If
-        dm.Add(Me)
+        For i As Integer = dm.Count - 1 To 0 Step -1
+            If Not CType(dm(i), WeakReference).IsAlive Then
+                dm.RemoveAt(i)
+            End If
+        Next
+        dm.Add(New WeakReference(Me))
     End Sub
     Public Property CodigoSistema() As String
         Get
