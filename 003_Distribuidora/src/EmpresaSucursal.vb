@@ -596,8 +596,10 @@ Public Class EmpresaSucursal
         EliminarLinea()
     End Sub
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
-        ' Clears only the input fields; rows already in the list stay as they are.
+        ' Clears the input fields and the edit state; rows already in the list stay as they are.
         AgregarDetalleNuevo()
+        EstadoDetalle = 0
+        Linea = 0
     End Sub
 
     Private Sub GuardarTodo()
@@ -678,6 +680,8 @@ Public Class EmpresaSucursal
 
 
             Try
+                ' The current list is written to the file first, so the rebuild below keeps it.
+                GuardarTodo()
                 Dim EnsambladoActual As Reflection.Assembly
                 Dim RutaXml As System.IO.FileInfo
 
