@@ -63,11 +63,12 @@ Public Class ExportarDatosBase
                     End If
                 End If
                 If (xn.Attributes.GetNamedItem("key").Value = Me.Name.ToString() & "Color1") Then
-                    ' Colours are stored by name, so they are rebuilt with Color.FromName.
-                    Me.TopLeftColor.Color = System.Drawing.Color.FromName(xn.Attributes.GetNamedItem("value").Value.ToString())
+                    ' Colours are stored by name, or as hex ARGB when they have no name, so they are
+                    ' rebuilt with ColorDesdeNombre.
+                    Me.TopLeftColor.Color = ColorDesdeNombre(xn.Attributes.GetNamedItem("value").Value.ToString())
                 End If
                 If (xn.Attributes.GetNamedItem("key").Value = Me.Name.ToString() & "Color2") Then
-                    Me.BottomRightColor.Color = System.Drawing.Color.FromName(xn.Attributes.GetNamedItem("value").Value.ToString())
+                    Me.BottomRightColor.Color = ColorDesdeNombre(xn.Attributes.GetNamedItem("value").Value.ToString())
                 End If
             End If
 

@@ -306,6 +306,17 @@ Module Principal
         MDI.WinPopup1.WinPopupGosth = True
     End Sub
 
+    ''' <summary>
+    ''' Rebuilds a form colour saved by its Name: a known name such as Moccasin, or the hex ARGB
+    ''' text that Name gives a colour without one, such as ff8040c0.
+    ''' </summary>
+    Public Function ColorDesdeNombre(ByVal nombre As String) As Color
+        Dim c As Color = Color.FromName(nombre)
+        Dim argb As Integer
+        If Not c.IsKnownColor AndAlso Integer.TryParse(nombre, Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, argb) Then c = Color.FromArgb(argb)
+        Return c
+    End Function
+
     Public Sub Configuraciones()
 
         Dim Config As Reflection.Assembly 'Represents an assembly, which is a reusable, versionable, and self-describing building block of a common language runtime application.
