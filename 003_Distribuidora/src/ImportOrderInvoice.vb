@@ -227,12 +227,12 @@ Public Class ImportOrderInvoice
                 TextBox3.Text = TextBox3.Text + "\ImportOrderInvoice_" + FECHA + ".txt"
             End If
         End If
-        ' Cargar is enabled whatever the dialog returned. The real guard is the SelectedPath check
+        ' Cargar is enabled whatever the dialog returned. The real guard is the destination check
         ' in cmdCargar_Click.
         cmdCargar.Enabled = True
     End Sub
     Private Sub cmdCargar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCargar.Click
-        If direccion.SelectedPath <> "" Then
+        If TextBox3.Text <> "" Then
             If validaciones() = True Then
                 armar_condiciones()
                 cargar_tabla()
@@ -244,7 +244,7 @@ Public Class ImportOrderInvoice
             Exit Sub
 
         End If
-        asistente(3)
+        If cmdExportar.Enabled Then asistente(3)
     End Sub
     Private Sub cargar_tabla()
         dtDescripcion.Rows.Clear()
@@ -320,6 +320,7 @@ Public Class ImportOrderInvoice
         Catch ex As Exception
             MsgBox(ex.ToString)
             Mensaje("Dirección No Válida")
+            Exit Sub
         Finally
             FileClose(1)
         End Try
