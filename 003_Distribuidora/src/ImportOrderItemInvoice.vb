@@ -280,8 +280,7 @@ Public Class ImportOrderItemInvoice
 
     ''' <summary>
     ''' Appends a timestamped file name to the chosen folder. When no folder was chosen, TextBox3
-    ''' stays empty but Cargar is still enabled; cmdCargar_Click checks direccion.SelectedPath
-    ''' instead.
+    ''' stays empty but Cargar is still enabled; cmdCargar_Click checks TextBox3 before loading.
     ''' </summary>
     Private Sub generar_nombre_archivo()
         generar_fecha()
@@ -298,7 +297,7 @@ Public Class ImportOrderItemInvoice
     Private Sub cmdCargar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCargar.Click
 
         ' Loads nothing until a destination folder has been chosen.
-        If Me.direccion.SelectedPath <> "" Then
+        If Me.TextBox3.Text.Trim <> "" Then
 
             If validaciones() Then
                 armar_condiciones()
@@ -310,7 +309,7 @@ Public Class ImportOrderItemInvoice
             Exit Sub
         End If
 
-        asistente(3)
+        If Me.cmdExportar.Enabled Then asistente(3)
 
     End Sub
 
@@ -426,6 +425,8 @@ Public Class ImportOrderItemInvoice
         Catch ex As Exception
             MsgBox(ex.ToString)
             Mensaje("Dirección No Válida")
+            asistente(3)
+            Exit Sub
         Finally
             FileClose(1)
 
@@ -467,10 +468,9 @@ Public Class ImportOrderItemInvoice
 
         '*** FECHA DESDE...HASTA 3*
 
-        Me.FechaDesde = Me.Fecha1.Text.Substring(0, 4) + "/" + Me.Fecha1.Text.Substring(4, 2) + "/" + Me.Fecha1.Text.Substring(6, 2)
-        Me.FechaHasta = Me.Fecha2.Text.Substring(0, 4) + "/" + Me.Fecha2.Text.Substring(4, 2) + "/" + Me.Fecha2.Text.Substring(6, 2)
-
         If Me.Fecha1.Text.Trim.Length <> 0 And Me.Fecha2.Text.Trim.Length <> 0 Then
+            Me.FechaDesde = Me.Fecha1.Text.Substring(0, 4) + "/" + Me.Fecha1.Text.Substring(4, 2) + "/" + Me.Fecha1.Text.Substring(6, 2)
+            Me.FechaHasta = Me.Fecha2.Text.Substring(0, 4) + "/" + Me.Fecha2.Text.Substring(4, 2) + "/" + Me.Fecha2.Text.Substring(6, 2)
             ' Single quotes are doubled so they stay inside the SQL string literal.
             condiciones = condiciones & "AND PR.FECHAPRESUPUESTO >= '" + Replace(FechaDesde, "'", "''") + "' " & " AND" & " PR.FECHAPRESUPUESTO <= '" + Replace(FechaHasta, "'", "''") + "' "
         End If
