@@ -261,7 +261,7 @@ Public Class ImportRegion
             End If
         End If
         ' Load is enabled even when the folder dialog was cancelled. cmdCargar_Click then decides
-        ' from the dialog's SelectedPath, not from TextBox3.
+        ' from the text in TextBox3.
         cmdCargar.Enabled = True
 
 
@@ -269,8 +269,8 @@ Public Class ImportRegion
     Private Sub cmdCargar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCargar.Click
         Dim seguir As Boolean
 
-        ' This test reads the folder dialog's SelectedPath, not the text in TextBox3.
-        If Not direccion.SelectedPath = "" Then
+        ' This test reads the text in TextBox3, not the folder dialog's SelectedPath.
+        If Not TextBox3.Text.Trim = "" Then
 
             seguir = validaciones()
 
@@ -398,6 +398,7 @@ Public Class ImportRegion
         Catch gen_ex As Exception
             MsgBox(gen_ex.ToString())
             Mensaje("Dirección No Válida")
+            Exit Sub
         Finally
             Dim nro As Integer() = {1}
             FileClose(nro)
