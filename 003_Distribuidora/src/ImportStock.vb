@@ -362,10 +362,10 @@ Public Class ImportStock
 
                     ' The value is zero when the received quantity is zero, otherwise price times
                     ' stock; a price of 12 and a stock of 3 give 36.
-                    If Val(temp05) = 0 Then
+                    If Val(temp05.Replace(",", ".")) = 0 Then
                         temp09 = 0      ' Costo Final
                     Else
-                        temp09 = Val(temp03) * Val(temp04)
+                        temp09 = Val(temp03.Replace(",", ".")) * Val(temp04.Replace(",", "."))
                     End If
 
                     temp10 = temp05   ' Costo sin IVA
@@ -389,7 +389,7 @@ Public Class ImportStock
                     ' A row with negative stock, or a product code not 5 or 6 characters long, is
                     ' blanked here. The non-empty check below then skips it, so no line is written
                     ' for it.
-                    If Val(temp11) < 0 Or temp01.Length < 5 Or temp01.Length > 6 Then
+                    If Val(temp11.Replace(",", ".")) < 0 Or temp01.Length < 5 Or temp01.Length > 6 Then
                         temp01 = ""
                         temp02 = ""
                         temp03 = ""
@@ -423,6 +423,7 @@ Public Class ImportStock
             MsgBox(ex.ToString)
 
             Principal.Mensaje("Dirección No Válida")
+            Exit Sub
         Finally
 
             ' Closing in Finally releases file number 1 even after an error, so the next export
