@@ -196,11 +196,11 @@ Public Class ImportVisit
             End If
         End If
         ' Cargar is enabled even if the dialog was cancelled. cmdCargar_Click checks
-        ' direccion.SelectedPath before loading.
+        ' the destination path before loading.
         cmdCargar.Enabled = True
     End Sub
     Private Sub cmdCargar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCargar.Click
-        If direccion.SelectedPath <> "" Then
+        If TextBox3.Text.Trim <> "" Then
             If validaciones() = True Then
                 armar_condiciones()
                 cargar_tabla()
@@ -210,7 +210,7 @@ Public Class ImportVisit
             cmddireccion.Focus()
             Exit Sub
         End If
-        asistente(3)
+        If cmdExportar.Enabled Then asistente(3)
     End Sub
     Private Sub cargar_tabla()
         dtDescripcion.Rows.Clear()
@@ -279,6 +279,7 @@ Public Class ImportVisit
         Catch error1
             MsgBox(error1.ToString())
             Mensaje("Dirección No Válida")
+            Exit Sub
         Finally
             ' FileClose takes a list of file numbers. This closes number 1 whether or not the loop
             ' finished.
