@@ -214,15 +214,13 @@ Module Principal
 
                 End While
             Catch ex As Exception
-
+                MsgBox(ex.Message, MsgBoxStyle.Critical)
             Finally
-                ' If BuscarConfiguracion failed, dr may be Nothing and this Close throws; the
-                ' outer Catch absorbs that, so a load failure is always silent.
                 dr.Close()
             End Try
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -367,8 +365,8 @@ Module Principal
         Try
             dr = SentParametros.BuscarParametro(EmpCodigo)
             Try
-                ' As with the general settings, the last row wins and any failure is silently
-                ' absorbed.
+                ' As with the general settings, the last row wins and any failure is reported
+                ' to the user.
                 While dr.Read
                     CUENTAMERCADERIA = dr("CUENTACOMPRA")
                     CUENTACOSTO = dr("CUENTATEMPORAL1")
@@ -377,13 +375,13 @@ Module Principal
                     CUENTACLIENTE = dr("CUENTATEMPORAL3")
                 End While
             Catch ex As Exception
-
+                MsgBox(ex.Message, MsgBoxStyle.Critical)
             Finally
                 dr.Close()
             End Try
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
