@@ -99,10 +99,10 @@ Public Class RegionUser
                     End If
                 End If
                 If nodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color1" Then
-                    TopLeftColor.Color = Color.FromName(nodo.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(nodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If nodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color2" Then
-                    BottomRightColor.Color = Color.FromName(nodo.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(nodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next
@@ -250,7 +250,7 @@ Public Class RegionUser
             cmddireccion.Focus()
             Exit Sub
         End If
-        asistente(3)
+        If cmdExportar.Enabled Then asistente(3)
     End Sub
     Private Sub cargar_tabla()
         dtDescripcion.Rows.Clear()
@@ -381,6 +381,7 @@ Public Class RegionUser
         Catch ex As Exception
             MsgBox(ex.ToString)
             Principal.Mensaje("Dirección No Válida")
+            Exit Sub
         Finally
             'cerramos el archivo
             FileClose(1)
