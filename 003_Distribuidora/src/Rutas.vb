@@ -273,8 +273,8 @@ Public Class Rutas
         cmdCargar.Enabled = True
     End Sub
     Private Sub cmdCargar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCargar.Click
-        ' The check uses the dialog's SelectedPath, not the text in TextBox3.
-        If direccion.SelectedPath <> "" Then
+        ' The check uses the text in TextBox3, not the dialog's SelectedPath.
+        If TextBox3.Text.Trim <> "" Then
             If validaciones() = True Then
                 armar_condiciones()
                 cargar_tabla()
@@ -284,7 +284,7 @@ Public Class Rutas
             cmddireccion.Focus()
             Exit Sub
         End If
-        asistente(3)
+        If cmdExportar.Enabled = True Then asistente(3)
     End Sub
     Private Sub cargar_tabla()
         dtDescripcion.Rows.Clear()
@@ -342,6 +342,7 @@ Public Class Rutas
         Catch ex As Exception
             MsgBox(ex.ToString)
             Mensaje("Dirección No Válida")
+            Exit Sub
         Finally
             'Cerramos el archivo
             FileClose(1)
