@@ -487,6 +487,7 @@ Public Class Usuario
         If Ubicacion <> 0 Then
             BindingContext(dsModulos, "Table").Position = Ubicacion - 1
             Ubicacion = 0
+            AsignarDataBindsModulos(dsModulos)
         Else
             BindingContext(dsModulos, "Table").Position -= 1
             AsignarDataBindsModulos(dsModulos)
@@ -1206,6 +1207,7 @@ Public Class Usuario
                     Mensaje("Modificaciones Establecidas con éxito")
                     Call desabilitar_checkbox()
                     Call AnteriorModulos()
+                    Call Ver_Check3()
 
                 Else
                     Mensaje("Ocurrió un error al establecer las modificaciones")
