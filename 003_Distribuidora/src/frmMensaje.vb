@@ -317,7 +317,7 @@ Public Class frmMensaje
             If nodos.Name = "add" Then
                 ' Every "add" node must have both key and value attributes, or GetNamedItem
                 ' returns Nothing and this line throws.
-                If nodos.Attributes.GetNamedItem("key").Value = "frmMensaje" Then
+                If nodos.Attributes.GetNamedItem("key").Value = "frmMensajeEstado" Then
                     ' Only "1" maximizes. Any other value, including an empty one, gives Normal.
                     If nodos.Attributes.GetNamedItem("value").Value = "1" Then
                         Me.WindowState = FormWindowState.Maximized
@@ -329,10 +329,10 @@ Public Class frmMensaje
                 If nodos.Attributes.GetNamedItem("key").Value = "frmMensajeColor1" Then
                     ' Color.FromName does not throw on an unknown name; it returns a colour that
                     ' is not a known colour.
-                    Me.TopLeftColor.Color = Color.FromName(nodos.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.TopLeftColor.Color = ColorDesdeNombre(nodos.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If nodos.Attributes.GetNamedItem("key").Value = "frmMensajeColor2" Then
-                    Me.BottomRightColor.Color = Color.FromName(nodos.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.BottomRightColor.Color = ColorDesdeNombre(nodos.Attributes.GetNamedItem("value").Value.ToString)
                 End If
 #End Region
             End If
