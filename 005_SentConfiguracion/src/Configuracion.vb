@@ -1,5 +1,4 @@
 Imports System.Data.SqlClient
-Imports System.Globalization
 
 ''' <summary>
 ''' Every method reuses the same fields (cnn, cmd, sql, da, ds, dr), so one instance must not serve
@@ -18,11 +17,6 @@ Public Class Configuracion
 
     Dim codPlanes As Long
     Dim strFecha As String
-    ''' <summary>
-    ''' es-PY with user overrides allowed. It is used only to parse the current time before it is
-    ''' stored as FECGRA.
-    ''' </summary>
-    Dim formato As New CultureInfo("es-PY", True)
     Dim fecha As DateTime
     Dim fechaActual As DateTime
 
@@ -80,7 +74,12 @@ Public Class Configuracion
 
         ' The codConfiguracion argument is always replaced here, so the value passed in is never
         ' used. The key comes from max.MaximoMas1 on the connection just opened.
-        codConfiguracion = max.MaximoMas1("CODCONFIGURACION", "CONFIGURACION", cnn)
+        Try
+            codConfiguracion = max.MaximoMas1("CODCONFIGURACION", "CONFIGURACION", cnn)
+        Catch
+            cnn.Close()
+            Throw
+        End Try
 
         ' A result of 0 becomes 1, so the stored key is never 0. That makes a return value of 0
         ' mean only that the Try block failed.
@@ -89,10 +88,10 @@ Public Class Configuracion
         End If
 
         'Insertando la fecha con fecha
-        fechaActual = DateTime.Parse(Now, formato)
+        fechaActual = Now
         ' FECGRA text comes from an implicit Date-to-String conversion, so its layout follows the
         ' thread culture. It is embedded in quotes, and SQL Server must be able to read that
-        ' layout as a date. This step, the connection and the key lookup all run outside Try, so
+        ' layout as a date. This step, the connection and the key lookup all run outside the main Try, so
         ' their errors reach the caller instead of producing 0.
         strFecha = fechaActual
 
@@ -490,33 +489,34 @@ Public Class Configuracion
         cnn = ser.Abrir
 
         'Insertando la fecha con la nueva hora 
-        fechaActual = DateTime.Parse(Now, formato)
+        fechaActual = Now
         ' Same timestamp rule as in Insertar: the text layout follows the thread culture. This
-        ' line runs outside Try, so a parse error reaches the caller.
+        ' line runs outside Try.
         strFecha = fechaActual
         Try
-            ' Unlike Insertar, each numeric argument here is compared with 0 through an implicit
-            ' String-to-Double conversion, so it must hold a number. An empty or non-numeric
-            ' string throws, the Catch returns False, and nothing is updated. CDbl follows the
+            ' Unlike Insertar, each non-empty numeric argument here is compared with 0 through an
+            ' implicit String-to-Double conversion, so it must hold a number. Empty text is stored
+            ' as NULL, as in Insertar. A non-numeric string throws, the Catch returns False, and
+            ' nothing is updated. CDbl follows the
             ' current culture, so under a comma-decimal culture "2,5" becomes 2.5 and Str then
             ' writes " 2.5".
-            If canDecimalesImporte = 0 Then
+            If canDecimalesImporte = "" OrElse canDecimalesImporte = 0 Then
                 canDecimalesImporte = "NULL"
             Else
                 canDecimalesImporte = Str(CDbl(canDecimalesImporte))
 
             End If
-            If canDecimalesCantidad = 0 Then
+            If canDecimalesCantidad = "" OrElse canDecimalesCantidad = 0 Then
                 canDecimalesCantidad = "NULL"
             Else
                 canDecimalesCantidad = Str(CDbl(canDecimalesCantidad))
             End If
-            If Moneda1 = 0 Then
+            If Moneda1 = "" OrElse Moneda1 = 0 Then
                 Moneda1 = "NULL"
             Else
                 Moneda1 = Str(CDbl(Moneda1))
             End If
-            If Moneda2 = 0 Then
+            If Moneda2 = "" OrElse Moneda2 = 0 Then
                 Moneda2 = "NULL"
             Else
                 Moneda2 = Str(CDbl(Moneda2))
@@ -539,27 +539,27 @@ Public Class Configuracion
                 Producto3 = "'" & Producto3.Replace("'", "''") & "'"
             End If
 
-            If CalcIva = 0 Then
+            If CalcIva = "" OrElse CalcIva = 0 Then
                 CalcIva = "NULL"
             Else
                 CalcIva = Str(CDbl(CalcIva))
             End If
-            If CalcDesc = 0 Then
+            If CalcDesc = "" OrElse CalcDesc = 0 Then
                 CalcDesc = "NULL"
             Else
                 CalcDesc = Str(CDbl(CalcDesc))
             End If
-            If PorcenDesc = 0 Then
+            If PorcenDesc = "" OrElse PorcenDesc = 0 Then
                 PorcenDesc = "NULL"
             Else
                 PorcenDesc = Str(CDbl(PorcenDesc))
             End If
-            If ConCostopp = 0 Then
+            If ConCostopp = "" OrElse ConCostopp = 0 Then
                 ConCostopp = "NULL"
             Else
                 ConCostopp = Str(CDbl(ConCostopp))
             End If
-            If Costuc = 0 Then
+            If Costuc = "" OrElse Costuc = 0 Then
                 Costuc = "NULL"
             Else
                 Costuc = Str(CDbl(Costuc))
@@ -616,33 +616,33 @@ Public Class Configuracion
                 Color10 = "'" & Color10.Replace("'", "''") & "'"
             End If
             ' As in Insertar, a size of 0 is written as NULL and reads back as 8.
-            If Tamano1 = 0 Then
+            If Tamano1 = "" OrElse Tamano1 = 0 Then
                 Tamano1 = "NULL"
             Else
                 Tamano1 = Str(CDbl(Tamano1))
             End If
-            If Tamano2 = 0 Then
+            If Tamano2 = "" OrElse Tamano2 = 0 Then
                 Tamano2 = "NULL"
             Else
                 Tamano2 = Str(CDbl(Tamano2))
             End If
-            If Tamano3 = 0 Then
+            If Tamano3 = "" OrElse Tamano3 = 0 Then
                 Tamano3 = "NULL"
             Else
                 Tamano3 = Str(CDbl(Tamano3))
             End If
-            If Tamano4 = 0 Then
+            If Tamano4 = "" OrElse Tamano4 = 0 Then
                 Tamano4 = "NULL"
             Else
                 Tamano4 = Str(CDbl(Tamano4))
             End If
 
-            If Tamano5 = 0 Then
+            If Tamano5 = "" OrElse Tamano5 = 0 Then
                 Tamano5 = "NULL"
             Else
                 Tamano5 = Str(CDbl(Tamano5))
             End If
-            If Tamano6 = 0 Then
+            If Tamano6 = "" OrElse Tamano6 = 0 Then
                 Tamano6 = "NULL"
             Else
                 Tamano6 = Str(CDbl(Tamano6))
@@ -653,7 +653,7 @@ Public Class Configuracion
             Else
                 FormatoFecha = "'" & FormatoFecha.Replace("'", "''") & "'"
             End If
-            If ConCompras = 0 Then
+            If ConCompras = "" OrElse ConCompras = 0 Then
 
                 ConCompras = "NULL"
 
@@ -661,7 +661,7 @@ Public Class Configuracion
                 ConCompras = Str(CDbl(ConCompras))
 
             End If
-            If ConVentas = 0 Then
+            If ConVentas = "" OrElse ConVentas = 0 Then
 
                 ConVentas = "NULL"
 
@@ -669,7 +669,7 @@ Public Class Configuracion
                 ConVentas = Str(CDbl(ConVentas))
 
             End If
-            If ConCaja = 0 Then
+            If ConCaja = "" OrElse ConCaja = 0 Then
 
                 ConCaja = "NULL"
 
@@ -677,7 +677,7 @@ Public Class Configuracion
                 ConCaja = Str(CDbl(ConCaja))
 
             End If
-            If ConCobros = 0 Then
+            If ConCobros = "" OrElse ConCobros = 0 Then
 
                 ConCobros = "NULL"
 
@@ -685,7 +685,7 @@ Public Class Configuracion
                 ConCobros = Str(CDbl(ConCobros))
 
             End If
-            If ConPagos = 0 Then
+            If ConPagos = "" OrElse ConPagos = 0 Then
 
                 ConPagos = "NULL"
 
@@ -693,7 +693,7 @@ Public Class Configuracion
                 ConPagos = Str(CDbl(ConPagos))
 
             End If
-            If ConBancos = 0 Then
+            If ConBancos = "" OrElse ConBancos = 0 Then
 
                 ConBancos = "NULL"
 
@@ -701,7 +701,7 @@ Public Class Configuracion
                 ConBancos = Str(CDbl(ConBancos))
 
             End If
-            If ConDevo = 0 Then
+            If ConDevo = "" OrElse ConDevo = 0 Then
 
                 ConDevo = "NULL"
 
@@ -709,7 +709,7 @@ Public Class Configuracion
                 ConDevo = Str(CDbl(ConDevo))
 
             End If
-            If ConTransfer = 0 Then
+            If ConTransfer = "" OrElse ConTransfer = 0 Then
 
                 ConTransfer = "NULL"
 
@@ -717,7 +717,7 @@ Public Class Configuracion
                 ConTransfer = Str(CDbl(ConTransfer))
 
             End If
-            If ConAjuste = 0 Then
+            If ConAjuste = "" OrElse ConAjuste = 0 Then
 
                 ConAjuste = "NULL"
 
@@ -725,7 +725,7 @@ Public Class Configuracion
                 ConAjuste = Str(CDbl(ConAjuste))
 
             End If
-            If ConTarje = 0 Then
+            If ConTarje = "" OrElse ConTarje = 0 Then
 
                 ConTarje = "NULL"
 
@@ -733,7 +733,7 @@ Public Class Configuracion
                 ConTarje = Str(CDbl(ConTarje))
 
             End If
-            If ConDebito = 0 Then
+            If ConDebito = "" OrElse ConDebito = 0 Then
 
                 ConDebito = "NULL"
 
@@ -741,7 +741,7 @@ Public Class Configuracion
                 ConDebito = Str(CDbl(ConDebito))
 
             End If
-            If ConCredito = 0 Then
+            If ConCredito = "" OrElse ConCredito = 0 Then
 
                 ConCredito = "NULL"
 
@@ -749,7 +749,7 @@ Public Class Configuracion
                 ConCredito = Str(CDbl(ConCredito))
 
             End If
-            If ConRetenPro = 0 Then
+            If ConRetenPro = "" OrElse ConRetenPro = 0 Then
 
                 ConRetenPro = "NULL"
 
@@ -757,7 +757,7 @@ Public Class Configuracion
                 ConRetenPro = Str(CDbl(ConRetenPro))
 
             End If
-            If ConRetenCli = 0 Then
+            If ConRetenCli = "" OrElse ConRetenCli = 0 Then
 
                 ConRetenCli = "NULL"
 
@@ -765,7 +765,7 @@ Public Class Configuracion
                 ConRetenCli = Str(CDbl(ConRetenCli))
 
             End If
-            If CueDifCamPago = 0 Then
+            If CueDifCamPago = "" OrElse CueDifCamPago = 0 Then
 
                 CueDifCamPago = "NULL"
 
@@ -773,7 +773,7 @@ Public Class Configuracion
                 CueDifCamPago = Str(CDbl(CueDifCamPago))
 
             End If
-            If CueDifCamCobro = 0 Then
+            If CueDifCamCobro = "" OrElse CueDifCamCobro = 0 Then
 
                 CueDifCamCobro = "NULL"
 
@@ -856,15 +856,17 @@ Public Class Configuracion
     Public Function DsRecorrerCodigo(ByVal codigo_empresa As Long) As DataSet
 
         ' Returns one row per configuration of the company: none if there is none, and several if
-        ' several exist. There is no Try, so errors reach the caller.
+        ' several exist. There is no Catch, so errors reach the caller.
         cnn = New SqlConnection
         cnn = ser.Abrir()
         da = New SqlDataAdapter
         da = New SqlDataAdapter("SELECT CODCONFIGURACION FROM CONFIGURACION WHERE CODEMPRESA = " & codigo_empresa & "", cnn)
         ds = New DataSet
-        da.Fill(ds)
-
-        cnn.Close()
+        Try
+            da.Fill(ds)
+        Finally
+            cnn.Close()
+        End Try
         Return ds
     End Function
 
@@ -896,7 +898,7 @@ Public Class Configuracion
             "rtrim(isnull(C.COLOR5, ' ')) as COLOR5, rtrim(isnull(C.COLOR6, ' ')) as COLOR6, rtrim(isnull(C.COLOR7, ' ')) as COLOR7, " & _
             "rtrim(isnull(C.COLOR8, ' ')) as COLOR8, rtrim(isnull(C.COLOR9, ' ')) as COLOR9, rtrim(isnull(C.COLOR10, ' ')) as COLOR10,  " & _
             "rtrim(isnull(C.TAMANO1, 8)) as TAMANO1, rtrim(isnull(C.TAMANO2, 8)) as TAMANO2, rtrim(isnull(C.TAMANO3, 8)) as TAMANO3, rtrim(isnull(C.TAMANO4, 8)) as TAMANO4, rtrim(isnull(C.TAMANO5, 8)) as TAMANO5, rtrim(isnull(C.TAMANO6, 8)) as TAMANO6, " & _
-            "rtrim(C.FORMATOFECHA) as FORMATOFECHA, rtrim(isnull(C.CONCOMPRAS, 0)) as CONCOMPRAS, rtrim(isnull(C.CONVENTAS, 0)) as CONVENTAS,  " & _
+            "rtrim(isnull(C.FORMATOFECHA, ' ')) as FORMATOFECHA, rtrim(isnull(C.CONCOMPRAS, 0)) as CONCOMPRAS, rtrim(isnull(C.CONVENTAS, 0)) as CONVENTAS,  " & _
             "rtrim(isnull(C.CONCAJA, 0)) as CONCAJA, rtrim(isnull(C.CONCOBROS, 0)) as CONCOBROS, rtrim(isnull(C.CONPAGOS, 0)) as CONPAGOS, " & _
             "rtrim(isnull(C.CONBANCOS, 0)) as CONBANCOS, rtrim(isnull(C.CONDEVO, 0)) as CONDEVO, rtrim(isnull(C.CONTRANSFER, 0)) as CONTRANSFER, rtrim(isnull(C.CONAJUSTE, 0)) as CONAJUSTE, rtrim(isnull(C.CONTARJE, 0)) as CONTARJE, " & _
             "rtrim(isnull(C.CONNDEBITO, 0)) as CONNDEBITO, rtrim(isnull(C.CONNCREDITO, 0)) AS CONNCREDITO, rtrim(isnull(C.CONRETENPRO, 0)) AS CONRETENPRO, " & _
@@ -920,6 +922,7 @@ Public Class Configuracion
             ' check for it before reading tables.
             Return ds
         Catch
+            cnn.Close()
         End Try
 
     End Function
@@ -946,7 +949,7 @@ Public Class Configuracion
                     "rtrim(isnull(C.COLOR2, ' ')) as COLOR2, rtrim(isnull(C.COLOR3, ' ')) as COLOR3, rtrim(isnull(C.COLOR4, ' ')) as COLOR4,  " & _
                     "rtrim(isnull(C.COLOR5, ' ')) as COLOR5, rtrim(isnull(C.COLOR6, ' ')) as COLOR6, rtrim(isnull(C.COLOR7, ' ')) as COLOR7, rtrim(isnull(C.COLOR8, ' ')) as COLOR8, rtrim(isnull(C.COLOR9, ' ')) as COLOR9, rtrim(isnull(C.COLOR10, ' ')) as COLOR10,  " & _
                     "rtrim(isnull(C.TAMANO1, 8)) as TAMANO1, rtrim(isnull(C.TAMANO2, 8)) as TAMANO2, rtrim(isnull(C.TAMANO3, 8)) as TAMANO3, rtrim(isnull(C.TAMANO4, 8)) as TAMANO4, rtrim(isnull(C.TAMANO5, 8)) as TAMANO5, rtrim(isnull(C.TAMANO6, 8)) as TAMANO6, " & _
-                    "rtrim(C.FORMATOFECHA) as FORMATOFECHA, rtrim(isnull(C.CONCOMPRAS, 0)) as CONCOMPRAS, rtrim(isnull(C.CONVENTAS, 0)) as CONVENTAS,  " & _
+                    "rtrim(isnull(C.FORMATOFECHA, ' ')) as FORMATOFECHA, rtrim(isnull(C.CONCOMPRAS, 0)) as CONCOMPRAS, rtrim(isnull(C.CONVENTAS, 0)) as CONVENTAS,  " & _
                     "rtrim(isnull(C.CONCAJA, 0)) as CONCAJA, rtrim(isnull(C.CONCOBROS, 0)) as CONCOBROS, rtrim(isnull(C.CONPAGOS, 0)) as CONPAGOS, rtrim(isnull(C.CONBANCOS, 0)) as CONBANCOS, rtrim(isnull(C.CONDEVO, 0)) as CONDEVO, rtrim(isnull(C.CONTRANSFER, 0)) as CONTRANSFER, rtrim(isnull(C.CONAJUSTE, 0)) as CONAJUSTE, rtrim(isnull(C.CONTARJE, 0)) as CONTARJE, rtrim(isnull(C.CONNDEBITO, 0)) as CONNDEBITO, rtrim(isnull(C.CONNCREDITO, 0)) AS CONNCREDITO, rtrim(isnull(C.CONRETENPRO, 0)) AS CONRETENPRO, rtrim(isnull(C.CONRETENCLI, 0)) AS CONRETENCLI,  " & _
                     "rtrim(isnull((SELECT RTRIM(PLA.CODPLANCUENTA) AS CodCuenta1 FROM PLANCUENTAS PLA WHERE C.CUEDIFCAMPAGO = PLA.CODPLANCUENTA), 0))  AS CUEDIFCAMPAGO,   " & _
                     "rtrim(isnull((SELECT RTRIM(PLA.NUMPLANCUENTA) AS Cuenta1 FROM PLANCUENTAS PLA WHERE C.CUEDIFCAMPAGO = PLA.CODPLANCUENTA), 0))  AS NUMDIFCAMPAGO,  " & _
@@ -957,11 +960,13 @@ Public Class Configuracion
 
         Try
             cmd = New SqlCommand(sql, cnn)
-            ' No CommandBehavior is passed, so closing the reader does not by itself close the
+            ' CommandBehavior.CloseConnection is passed, so closing the reader also closes the
             ' connection.
-            dr = cmd.ExecuteReader()
+            dr = cmd.ExecuteReader(System.Data.CommandBehavior.CloseConnection)
             BuscarConfiguracion = dr
         Catch
+            cnn.Close()
+            Throw
         Finally
         End Try
     End Function
