@@ -65,7 +65,7 @@ Partial Public Class Exportar
                        " from DEVOLUCION D " & vbCrLf & _
                        " inner join DEVOLUCIONDETALLE DD on D.CODDEVOLUCION = DD.CODDEVOLUCION " & vbCrLf & _
                        " inner join VENTAS V on D.CODVENTA = V.CODVENTA " & vbCrLf & _
-                       " inner join VENTASDETALLE VD on V.CODVENTA = VD.CODVENTA and DD.CODPRODUCTO = VD.CODPRODUCTO " & vbCrLf & _
+                       " inner join (select CODVENTA, CODPRODUCTO, max(CODSUCURSAL) as CODSUCURSAL from VENTASDETALLE group by CODVENTA, CODPRODUCTO) VD on V.CODVENTA = VD.CODVENTA and DD.CODPRODUCTO = VD.CODPRODUCTO " & vbCrLf & _
                        " inner join PEDIDO PE on V.CODPEDIDO = PE.CODPEDIDO " & vbCrLf & _
                        " inner join PRODUCTOS P on DD.CODPRODUCTO = P.CODPRODUCTO " & vbCrLf & _
                        " inner join IVA I on P.CODIVA = I.CODIVA " & vbCrLf & _
@@ -293,7 +293,7 @@ Partial Public Class Exportar
                             If carpeta = "bin" Then
                                 path = path.Substring(0, path.Length - 4)
                             End If
-                            path = path & "\Reg_Error\" & "ErrorInsercionTransaccionDevolucion_" & Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & Now.Hour.ToString & Now.Minute.ToString & "_" & i.ToString & ".txt"
+                            path = path & "\Reg_Error\ErrorInsercionTransaccionDevolucion_" & Now.ToString("yyyyMMdd_HHmm") & "_" & k.ToString & "_" & i.ToString & ".txt"
 
                             Dim fs As IO.FileStream = IO.File.Create(path)
                             Dim info As Byte() = New System.Text.UTF8Encoding(True).GetBytes("DEVOLUCION;" & vbCrLf & "codEmpresaAJ: " & codEmpresa_AJ.ToString & ";" & vbCrLf & "Comprobante: " & numComprobante.ToString & ";" & vbCrLf & "Agencia: " & codAgencia.ToString & ";" & vbCrLf & "Deposito: " & codDeposito.ToString & ";" & vbCrLf & "Articulo: " & nroArticulo.ToString & ";" & vbCrLf & "Error: " & ex.Message & ";" & vbCrLf & "Sentencia: " & sql2.ToString)
