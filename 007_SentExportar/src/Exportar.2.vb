@@ -72,7 +72,7 @@ Partial Public Class Exportar
                     For ii = 0 To dtDatos.Rows.Count - 1
 
                         numLinea = dtDatos.Rows(ii)("NUMLINEA")
-                        desLinea = dtDatos.Rows(ii)("DESLINEA")
+                        desLinea = dtDatos.Rows(ii)("DESLINEA").ToString()
 
                         ' A failing row is logged to a file and the loop goes on with the next
                         ' one.
