@@ -46,7 +46,7 @@ Partial Public Class Exportar
                        " substring(M.DESMONEDA, 1, 50) as DESMONEDA, " & vbCrLf & _
                        " cast(M.DECIMALES as smallint) as DECIMALES, " & vbCrLf & _
                        " FECHAMOVIMIENTO as FECHACAMBIO, " & vbCrLf & _
-                       " cast(FACTORVENTA as decimal) as MONTOCAMBIO " & vbCrLf & _
+                       " FACTORVENTA as MONTOCAMBIO " & vbCrLf & _
                        " from MONEDA M inner join COTIZACION C on M.CODMONEDA = C.CODMONEDA " & vbCrLf & _
                        " where M.CODEMPRESA = " & codEmpresa & vbCrLf
 
