@@ -355,12 +355,11 @@ Partial Public Class Exportar
 
                 sql1 = ""
                 ' NOMBRE and APELLIDO are joined with one space and cut to 50 characters. A null
-                ' RUC becomes an empty string so the String variable below can take it. If NOMBRE
-                ' or APELLIDO is null, the joined value is null, and reading it below throws
-                ' outside the per-row handler.
+                ' RUC becomes an empty string so the String variable below can take it. A null
+                ' NOMBRE or APELLIDO is read as an empty string in the same way.
                 sql1 = " select CODPROVEEDOR, " & vbCrLf & _
-                        " substring(rtrim(NOMBRE) + ' ' + rtrim(APELLIDO), 1, 50) as DESPROVEEDOR, " & vbCrLf & _
-                        " substring(rtrim(APELLIDO), 1, 50) as RAZONSOCIAL, " & vbCrLf & _
+                        " substring(rtrim(isnull(NOMBRE, '')) + ' ' + rtrim(isnull(APELLIDO, '')), 1, 50) as DESPROVEEDOR, " & vbCrLf & _
+                        " isnull(substring(rtrim(APELLIDO), 1, 50), '') as RAZONSOCIAL, " & vbCrLf & _
                         " isnull(substring(rtrim(RUC), 1, 12), '') as RUC " & vbCrLf & _
                         " from PROVEEDOR where NUMPROVEEDOR = '80009641-0' and CODEMPRESA = " & codEmpresa & vbCrLf
 
