@@ -19,8 +19,7 @@ Partial Public Class Exportar
             MsgBox("No existe código de Sucursal - Empresa")
             Return False
         Else
-            ser1.Abrir(sqlc1)
-            ser2.Abrir(sqlc2)
+            AbrirConexiones()
             Dim codEmpresaAJ As Long
             Dim codSucursal As Long
             Try
@@ -162,12 +161,12 @@ Partial Public Class Exportar
                                 End Try
 
                                 Dim linea As String
-                                ' The date and time parts have no zero padding, and File.Create
-                                ' replaces an existing file. The row index k keeps rows that fail
-                                ' in the same minute apart. If Reg_Error does not exist,
-                                ' File.Create throws to the outer handler and the whole export
-                                ' stops.
-                                nomArchivo = nomArchivo + "\Reg_Error\" + "ErrorInsercionVendedor_" + Now.Year.ToString + Now.Month.ToString + Now.Day.ToString + "_" + Now.Hour.ToString + Now.Minute.ToString + "_" + k.ToString + ".txt"
+                                ' The date and time parts are zero-padded, and File.Create
+                                ' replaces an existing file. The branch index j and row index k
+                                ' keep rows that fail in the same minute apart. If Reg_Error does
+                                ' not exist, File.Create throws to the outer handler and the whole
+                                ' export stops.
+                                nomArchivo = nomArchivo + "\Reg_Error\ErrorInsercionVendedor_" + Now.ToString("yyyyMMdd_HHmm") + "_" + j.ToString + "_" + k.ToString + ".txt"
                                 Dim fileError As FileStream = File.Create(nomArchivo)
                                 Dim info As Byte()
                                 ' GetBytes writes no byte order mark, whatever the True argument
@@ -210,8 +209,7 @@ Partial Public Class Exportar
             MsgBox("No existe código de Sucursal - Empresa")
             Return False
         Else
-            ser1.Abrir(sqlc1)
-            ser2.Abrir(sqlc2)
+            AbrirConexiones()
             Dim i, codEmpresaAJ As Long
             Dim codSucursal As Long
             Try
@@ -282,7 +280,7 @@ Partial Public Class Exportar
                                 Dim linea As String
                                 ' i is the row index here, and it plays the role k has in the
                                 ' salesperson error file name.
-                                nomArchivo = nomArchivo + "\Reg_Error\" + "ErrorInsercionListaPrecio_" + Now.Year.ToString + Now.Month.ToString + Now.Day.ToString + "_" + Now.Hour.ToString + Now.Minute.ToString + "_" + i.ToString + ".txt"
+                                nomArchivo = nomArchivo + "\Reg_Error\ErrorInsercionListaPrecio_" + Now.ToString("yyyyMMdd_HHmm") + "_" + j.ToString + "_" + i.ToString + ".txt"
                                 Dim fileError As FileStream = File.Create(nomArchivo)
                                 Dim info As Byte()
                                 Dim info2 As New UTF8Encoding(True)

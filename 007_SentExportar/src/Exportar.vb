@@ -29,6 +29,20 @@ Partial Public Class Exportar
         sqlc2 = New SqlConnection
         sqlc3 = New SqlConnection
     End Sub
+
+    ''' <summary>
+    ''' Opens sqlc1 and sqlc2. When the second one cannot be opened, the first is closed again
+    ''' before the error reaches the caller.
+    ''' </summary>
+    Private Sub AbrirConexiones()
+        ser1.Abrir(sqlc1)
+        Try
+            ser2.Abrir(sqlc2)
+        Catch
+            ser1.Cerrar(sqlc1)
+            Throw
+        End Try
+    End Sub
 #Region "SUCURSAL Y AGENCIA"
     ''' <summary>
     ''' Lists only branches with no CODSUCURSALPERTENECE, that is rows that belong to no other
