@@ -72,7 +72,7 @@ Partial Public Class Exportar
                     " isnull(P.CODIVA, 1) as CODIVA, " & vbCrLf & _
                     " cast(I.NUMIVA as integer) as NUMIVA, " & vbCrLf & _
                     " cast(isnull((select sum(CANTIDAD) from PRODUCTOSUCURSAL where " & vbCrLf & _
-                    " CODPRODUCTO = P.CODPRODUCTO), 0) as decimal) as EXISTENCIATOTAL, " & vbCrLf & _
+                    " CODPRODUCTO = P.CODPRODUCTO), 0) as numeric(18,5)) as EXISTENCIATOTAL, " & vbCrLf & _
                     " case isnull(P.PRODUCTOACTIVO, 0) when 1 then 'A' else 'I' end as PRODUCTOACTIVO, " & vbCrLf & _
                     " isnull(P.CODCATEGORIA, 0) as CODCATEGORIA, " & vbCrLf & _
                     " cast(CP.NUMCATEGORIA as integer) as NUMCATEGORIA, " & vbCrLf & _
@@ -192,7 +192,7 @@ Partial Public Class Exportar
                         NUMUNIDADMEDIDA = dtDatos.Rows(i).Item("NUMMEDIDA")
                         If NUMUNIDADMEDIDA = "0" Then NUMUNIDADMEDIDA = "NULL"
                         UNIDADESTADISTICA = dtDatos.Rows(i).Item("UNIDADESTADISTICA")
-                        If UNIDADESTADISTICA = "0" Then UNIDADESTADISTICA = "NULL"
+                        If CDec(dtDatos.Rows(i).Item("UNIDADESTADISTICA")) = 0 Then UNIDADESTADISTICA = "NULL"
                         UNIDADESTADISTICA = UNIDADESTADISTICA.Replace(".", "").Replace(",", ".")
                         PESO = dtDatos.Rows(i).Item("PESOMAXIMO")
                         PESO = PESO.Replace(".", "").Replace(",", ".")
