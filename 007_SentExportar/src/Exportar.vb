@@ -203,15 +203,12 @@ Partial Public Class Exportar
                             End Try
 
 
-                            ' Date parts are not zero-padded, so month 1 day 12 and month 11 day 2
-                            ' both give "112". With minute resolution and only the row index i,
-                            ' File.Create overwrites an earlier file of the same name. The
-                            ' Reg_Error folder must already exist, because File.Create does not
-                            ' create folders and its exception ends the whole export through the
-                            ' outer Catch.
-                            AppPath = AppPath & "\Reg_Error\ErrorInsercionAgencia_" & Now.Year.ToString _
-                                & Now.Month.ToString & Now.Day.ToString & "_" & Now.Hour.ToString & Now.Minute.ToString _
-                                & "_" & i.ToString & ".txt"
+                            ' Date parts are zero-padded and the name carries the branch index w
+                            ' and the row index i, so each failed record of a minute keeps its own
+                            ' file. The Reg_Error folder must already exist, because File.Create
+                            ' does not create folders and its exception ends the whole export
+                            ' through the outer Catch.
+                            AppPath = AppPath & "\Reg_Error\ErrorInsercionAgencia_" & Now.ToString("yyyyMMdd_HHmm") & "_" & w.ToString & "_" & i.ToString & ".txt"
                             ' Blocks until the user closes the box, once per failed row.
                             MsgBox(AppPath)
 
@@ -336,9 +333,7 @@ Partial Public Class Exportar
                             End Try
 
 
-                            AppPath = AppPath & "\Reg_Error\ErrorInsercionRegimen_" & Now.Year.ToString _
-                                & Now.Month.ToString & Now.Day.ToString & "_" & Now.Hour.ToString & Now.Minute.ToString _
-                                & "_" & i.ToString & ".txt"
+                            AppPath = AppPath & "\Reg_Error\ErrorInsercionRegimen_" & Now.ToString("yyyyMMdd_HHmm") & "_" & w.ToString & "_" & i.ToString & ".txt"
 
                             Dim info As FileStream = File.Create(AppPath)
                             Dim utfEncoder As System.Text.UTF8Encoding = New System.Text.UTF8Encoding(True)
@@ -449,9 +444,7 @@ Partial Public Class Exportar
                             End Try
 
 
-                            AppPath = AppPath & "\Reg_Error\ErrorInsercionMarca_" & Now.Year.ToString _
-                                & Now.Month.ToString & Now.Day.ToString & "_" & Now.Hour.ToString & Now.Minute.ToString _
-                                & "_" & i.ToString & ".txt"
+                            AppPath = AppPath & "\Reg_Error\ErrorInsercionMarca_" & Now.ToString("yyyyMMdd_HHmm") & "_" & w.ToString & "_" & i.ToString & ".txt"
 
                             Dim info As FileStream = File.Create(AppPath)
                             Dim utfEncoder As System.Text.UTF8Encoding = New System.Text.UTF8Encoding(True)
