@@ -124,6 +124,7 @@ Partial Public Class Informes
         Catch ex As Exception
             MsgBox("Error" & vbNewLine & ex.Message)
         Finally
+            ser.Cerrar(sqlc)
         End Try
         Return ds
     End Function
