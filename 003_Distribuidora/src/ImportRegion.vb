@@ -284,7 +284,7 @@ Public Class ImportRegion
             Exit Sub
         End If
 
-        asistente(3)
+        If cmdExportar.Enabled Then asistente(3)
 
     End Sub
 

@@ -272,8 +272,8 @@ Public Class ImportStock
 
     Private Sub cmdCargar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCargar.Click
 
-        ' This checks the dialog's SelectedPath, not the text of TextBox3.
-        If direccion.SelectedPath <> "" Then
+        ' This checks the text of TextBox3, not the dialog's SelectedPath.
+        If TextBox3.Text.Trim <> "" Then
             If validaciones() Then
                 Call armar_condiciones()
                 Call cargar_tabla()
@@ -285,7 +285,7 @@ Public Class ImportStock
 
         End If
 
-        asistente(3) ' Pasos de la Tarea Asistente..
+        If cmdExportar.Enabled Then asistente(3) ' Pasos de la Tarea Asistente..
 
     End Sub
 

@@ -238,9 +238,8 @@ Public Class RegionUser
     End Sub
 
     Private Sub cmdCargar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCargar.Click
-        ' The check uses the dialog's last selected path, not TextBox3. A folder must have been
-        ' picked through Destino at least once.
-        If direccion.SelectedPath <> "" Then
+        ' The check uses the destination in TextBox3, which a cancelled Destino leaves empty.
+        If TextBox3.Text.Trim <> "" Then
             If validaciones() Then
                 armar_condiciones()
                 cargar_tabla()

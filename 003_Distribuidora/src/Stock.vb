@@ -240,7 +240,7 @@ Public Class Stock
             End If
         End If
         ' Enabled even when the folder dialog was cancelled. cmdCargar_Click checks
-        ' direccion.SelectedPath before loading.
+        ' the destination path before loading.
         cmdCargar.Enabled = True
     End Sub
     Private Sub generar_fecha()
@@ -255,8 +255,8 @@ Public Class Stock
         FECHA = AA & MM & DD & HH & MIN
     End Sub
     Private Sub cmdCargar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCargar.Click
-        ' Tests the dialog's path, not the text in TextBox3.
-        If direccion.SelectedPath <> "" Then
+        ' Tests the text in TextBox3, not the dialog's path.
+        If TextBox3.Text.Trim <> "" Then
             If validaciones() Then
                 armar_condiciones()
                 cargar_tabla()
@@ -266,7 +266,7 @@ Public Class Stock
             cmddireccion.Focus()
             Exit Sub
         End If
-        asistente(3)
+        If cmdExportar.Enabled Then asistente(3)
     End Sub
     Private Sub cargar_tabla()
         dtDescripcion.Rows.Clear()
@@ -343,6 +343,7 @@ Public Class Stock
         Catch exc As Exception
             MsgBox(exc.ToString)
             Call Mensaje("Dirección No Válida")
+            Exit Sub
         Finally
             FileClose(1)
         End Try

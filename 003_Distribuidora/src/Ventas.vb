@@ -229,7 +229,7 @@ Public Class Ventas
     ''' passes.
     ''' </summary>
     Private Sub cmdCargar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCargar.Click
-        If direccion.SelectedPath <> "" Then
+        If TextBox3.Text.Trim <> "" Then
             If validaciones() Then
                 armar_condiciones()
                 cargar_tabla()
@@ -239,7 +239,7 @@ Public Class Ventas
             cmddireccion.Focus()
             Exit Sub
         End If
-        asistente(3)
+        If cmdExportar.Enabled Then asistente(3)
     End Sub
     ''' <summary>
     ''' The previous rows are cleared before the new table replaces them; an empty result resets the
@@ -352,6 +352,7 @@ Public Class Ventas
         Catch ex As Exception
             MsgBox(ex.ToString)
             Mensaje("Dirección No Válida")
+            Exit Sub
         Finally
             FileClose(1)
         End Try
