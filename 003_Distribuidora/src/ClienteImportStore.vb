@@ -49,7 +49,7 @@ Public Class ClienteImportStore
     Private Sub ColorChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TopLeftColor.ColorChanged, BottomRightColor.ColorChanged
         'Cause a repaint with every color change
         Me.Refresh()
-        ' Colour names are stored so that Color.FromName in Configuraciones can read them back.
+        ' Colour names are stored so that ColorDesdeNombre in Configuraciones can read them back.
         Color1 = TopLeftColor.Color.Name.ToString
         Color2 = BottomRightColor.Color.Name.ToString
     End Sub
@@ -104,10 +104,10 @@ Public Class ClienteImportStore
                     End If
                 End If
                 If (subNode.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color1") Then
-                    Me.TopLeftColor.Color = Color.FromName(subNode.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.TopLeftColor.Color = ColorDesdeNombre(subNode.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If (subNode.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color2") Then
-                    Me.BottomRightColor.Color = Color.FromName(subNode.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.BottomRightColor.Color = ColorDesdeNombre(subNode.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

@@ -111,11 +111,11 @@ Public Class ExportarTransaccionesGestion
                 End If
 
                 If xmlNodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
-                    TopLeftColor.Color = Color.FromName(xmlNodo.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(xmlNodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
 
                 If xmlNodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
-                    BottomRightColor.Color = Color.FromName(xmlNodo.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(xmlNodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

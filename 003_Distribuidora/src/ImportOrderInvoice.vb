@@ -86,10 +86,10 @@ Public Class ImportOrderInvoice
                     End If
                 End If
                 If oxmlhijo.Attributes.GetNamedItem("key").Value = Me.Name.ToString() + "Color1" Then
-                    Me.TopLeftColor.Color = System.Drawing.Color.FromName(oxmlhijo.Attributes.GetNamedItem("value").Value.ToString())
+                    Me.TopLeftColor.Color = ColorDesdeNombre(oxmlhijo.Attributes.GetNamedItem("value").Value.ToString())
                 End If
                 If oxmlhijo.Attributes.GetNamedItem("key").Value = Me.Name.ToString() + "Color2" Then
-                    Me.BottomRightColor.Color = System.Drawing.Color.FromName(oxmlhijo.Attributes.GetNamedItem("value").Value.ToString())
+                    Me.BottomRightColor.Color = ColorDesdeNombre(oxmlhijo.Attributes.GetNamedItem("value").Value.ToString())
                 End If
             End If
         Next

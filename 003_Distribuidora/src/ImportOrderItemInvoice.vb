@@ -119,11 +119,11 @@ Public Class ImportOrderItemInvoice
                 End If
 
                 If nodes.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
-                    Me.TopLeftColor.Color = Drawing.Color.FromName(nodes.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.TopLeftColor.Color = ColorDesdeNombre(nodes.Attributes.GetNamedItem("value").Value.ToString)
                 End If
 
                 If nodes.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
-                    Me.BottomRightColor.Color = Drawing.Color.FromName(nodes.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.BottomRightColor.Color = ColorDesdeNombre(nodes.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

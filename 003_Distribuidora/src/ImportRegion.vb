@@ -97,13 +97,13 @@ Public Class ImportRegion
                 End If
 
                 If myXmlNode.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
-                    ' Color.FromName with a name it does not know gives a colour whose ARGB parts
-                    ' are all zero, not an exception.
-                    Me.TopLeftColor.Color = Color.FromName(myXmlNode.Attributes.GetNamedItem("value").Value.ToString)
+                    ' A name that is neither a known colour nor hex ARGB text gives a colour whose
+                    ' ARGB parts are all zero, not an exception.
+                    Me.TopLeftColor.Color = ColorDesdeNombre(myXmlNode.Attributes.GetNamedItem("value").Value.ToString)
                 End If
 
                 If myXmlNode.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
-                    Me.BottomRightColor.Color = Color.FromName(myXmlNode.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.BottomRightColor.Color = ColorDesdeNombre(myXmlNode.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

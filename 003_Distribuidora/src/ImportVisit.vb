@@ -66,10 +66,10 @@ Public Class ImportVisit
                     End If
                 End If
                 If Node.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
-                    TopLeftColor.Color = Drawing.Color.FromName(Node.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(Node.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If Node.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
-                    BottomRightColor.Color = Drawing.Color.FromName(Node.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(Node.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

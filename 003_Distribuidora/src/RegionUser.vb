@@ -45,8 +45,8 @@ Public Class RegionUser
 #End Region
 
     ''' <summary>
-    ''' The colour's Name is stored so Color.FromName can rebuild it on load. A named colour such as
-    ''' Moccasin survives the round trip.
+    ''' The colour's Name is stored so ColorDesdeNombre can rebuild it on load. A named colour such as
+    ''' Moccasin survives the round trip, and so does the hex name of a colour without one.
     ''' </summary>
     Private Sub ColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles BottomRightColor.ColorChanged, TopLeftColor.ColorChanged
         Me.Refresh()
@@ -81,7 +81,7 @@ Public Class RegionUser
     ''' <summary>
     ''' Settings come from ElriVo.xml beside the executing assembly, under configuration/Usuario.
     ''' An add entry keyed by the form name holds "1" for maximised. The keys name+"Color1" and
-    ''' name+"Color2" hold colour names for Color.FromName.
+    ''' name+"Color2" hold colour names for ColorDesdeNombre.
     ''' </summary>
     Private Sub Configuraciones()
         Dim assembly As Assembly = Assembly.GetExecutingAssembly()

@@ -29,8 +29,8 @@ Public Class Rutas
     Dim AUX As String
 
     ''' <summary>
-    ''' Refresh repaints the gradient with the new colours. Color.Name gives the known-colour name
-    ''' that Color.FromName reads back in Configuraciones.
+    ''' Refresh repaints the gradient with the new colours. Color.Name gives the colour name (hex
+    ''' ARGB for a colour without one) that ColorDesdeNombre reads back in Configuraciones.
     ''' </summary>
     Private Sub ColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles BottomRightColor.ColorChanged, TopLeftColor.ColorChanged
         Refresh()
@@ -95,11 +95,11 @@ Public Class Rutas
                     End If
                 End If
                 If ContenidoInicial.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
-                    TopLeftColor.Color = Color.FromName(ContenidoInicial. _
+                    TopLeftColor.Color = ColorDesdeNombre(ContenidoInicial. _
                             Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If ContenidoInicial.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
-                    BottomRightColor.Color = Color.FromName(ContenidoInicial. _
+                    BottomRightColor.Color = ColorDesdeNombre(ContenidoInicial. _
                             Attributes.GetNamedItem("value").Value.ToString())
                 End If
                 '============================================================================================================

@@ -104,12 +104,12 @@ Public Class Stock
                     End If
                 End If
                 If XmlNode.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
-                    ' Color.FromName returns a colour whose ARGB value is zero for a name it does
+                    ' ColorDesdeNombre returns a colour whose ARGB value is zero for a name it does
                     ' not know.
-                    TopLeftColor.Color = Color.FromName(XmlNode.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(XmlNode.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If XmlNode.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
-                    BottomRightColor.Color = Color.FromName(XmlNode.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(XmlNode.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

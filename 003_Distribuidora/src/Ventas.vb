@@ -73,10 +73,10 @@ Public Class Ventas
                     End If
                 End If
                 If ningunNodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
-                    TopLeftColor.Color = Drawing.Color.FromName(ningunNodo.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(ningunNodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If ningunNodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
-                    BottomRightColor.Color = Drawing.Color.FromName(ningunNodo.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(ningunNodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

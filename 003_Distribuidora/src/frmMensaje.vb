@@ -244,7 +244,7 @@ Public Class frmMensaje
     ''' </summary>
     Private Sub ColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles BottomRightColor.ColorChanged, TopLeftColor.ColorChanged
         Me.Refresh()
-        ' Color.Name gives "SteelBlue" for a named colour, which Color.FromName reads back in
+        ' Color.Name gives "SteelBlue" for a named colour, which ColorDesdeNombre reads back in
         ' Configuraciones.
         Me.color1 = Me.TopLeftColor.Color.Name.ToString
         Me.color2 = Me.BottomRightColor.Color.Name.ToString
@@ -327,7 +327,7 @@ Public Class frmMensaje
                 End If
 #Region "Colores del Formulario"
                 If nodos.Attributes.GetNamedItem("key").Value = "frmMensajeColor1" Then
-                    ' Color.FromName does not throw on an unknown name; it returns a colour that
+                    ' ColorDesdeNombre does not throw on an unknown name; it returns a colour that
                     ' is not a known colour.
                     Me.TopLeftColor.Color = ColorDesdeNombre(nodos.Attributes.GetNamedItem("value").Value.ToString)
                 End If
