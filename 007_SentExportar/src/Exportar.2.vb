@@ -252,7 +252,7 @@ Partial Public Class Exportar
                     For ii = 0 To dtDatos.Rows.Count - 1
 
                         numUMedida = dtDatos.Rows(ii)("NUMMEDIDA")
-                        desUMedida = dtDatos.Rows(ii)("DESMEDIDA")
+                        desUMedida = dtDatos.Rows(ii)("DESMEDIDA").ToString()
 
                         Try
 
@@ -412,7 +412,7 @@ Partial Public Class Exportar
                     For ii = 0 To dtDatos.Rows.Count - 1
 
                         numZona = dtDatos.Rows(ii)("NUMZONA")
-                        desZona = dtDatos.Rows(ii)("DESZONA")
+                        desZona = dtDatos.Rows(ii)("DESZONA").ToString()
 
                         Try
 

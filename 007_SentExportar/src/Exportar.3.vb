@@ -66,7 +66,7 @@ Partial Public Class Exportar
 
                     For j = 0 To dtDatos.Rows.Count - 1
                         CodMoneda = dtDatos.Rows(j)("CODMONEDA")
-                        DesMoneda = dtDatos.Rows(j)("DESMONEDA")
+                        DesMoneda = dtDatos.Rows(j)("DESMONEDA").ToString()
                         Decimales = dtDatos.Rows(j)("DECIMALES")
                         FechaCambio = dtDatos.Rows(j)("FECHACAMBIO")
                         MontoCambio = dtDatos.Rows(j)("MONTOCAMBIO")
@@ -253,7 +253,7 @@ Partial Public Class Exportar
                         ' the filter. Values outside the smallint range of @CODIGO fail that row
                         ' and go to the error log.
                         CodDivision = dtDatos.Rows(j)("NUMFAMILIA")
-                        DesDivision = dtDatos.Rows(j)("DESFAMILIA")
+                        DesDivision = dtDatos.Rows(j)("DESFAMILIA").ToString()
 
                         Try
                             If codigoEmpresaAJ = 6 Then
@@ -372,7 +372,7 @@ Partial Public Class Exportar
                         ' The target code is NUMRUBRO. CODRUBRO is used only for the PRODUCTOS
                         ' filter. Out-of-range smallint values fail the row into the log.
                         CodTipo = dtDatos.Rows(j)("NUMRUBRO")
-                        DesTipo = dtDatos.Rows(j)("DESRUBRO")
+                        DesTipo = dtDatos.Rows(j)("DESRUBRO").ToString()
 
                         Try
                             If codigoEmpresaAJ = 6 Then

@@ -53,7 +53,7 @@ Partial Public Class Exportar
                         ' so a value outside -32768 to 32767 fails when the command runs and is
                         ' logged for this row only.
                         codRamo = dtDatos.Rows(j)("NUMRAMO")
-                        Desramo = dtDatos.Rows(j)("DESRAMO")
+                        Desramo = dtDatos.Rows(j)("DESRAMO").ToString()
 
                         ' A failure inside this block is logged to a file and the loop goes on
                         ' with the next row. It does not by itself make the method return False.
@@ -180,7 +180,7 @@ Partial Public Class Exportar
                     Dim Descanal As String = ""
                     For j As Integer = 0 To dtDatos.Rows.Count - 1
                         codCanal = dtDatos.Rows(j)("NUMCANALVENTA")
-                        Descanal = dtDatos.Rows(j)("DESCANALVENTA")
+                        Descanal = dtDatos.Rows(j)("DESCANALVENTA").ToString()
 
                         Try
                             If codEmpresaEEDD = 6 Then
@@ -276,7 +276,7 @@ Partial Public Class Exportar
                     Dim DesClasificacion As String = ""
                     For j As Integer = 0 To dtDatos.Rows.Count - 1
                         codClasificacion = dtDatos.Rows(j)("NUMSEGMENTO")
-                        DesClasificacion = dtDatos.Rows(j)("DESSEGMENTO")
+                        DesClasificacion = dtDatos.Rows(j)("DESSEGMENTO").ToString()
 
                         Try
                             If codEmpresaEEDD = 6 Then

@@ -79,7 +79,7 @@ Partial Public Class Exportar
                             Else
                                 codigoAJ = dtDatos.Rows(k).Item("NUMVENDEDOR")
                             End If
-                            vendedor = dtDatos.Rows(k).Item("DESVENDEDOR")
+                            vendedor = dtDatos.Rows(k).Item("DESVENDEDOR").ToString()
                             codSucPertenece = dtDatos.Rows(k).Item("NUMSUCURSALPERTENECE")
                             ' Branch number 148 is written as agency 10 with deposit 5, and branch
                             ' 4 gets deposit 4. Any other branch keeps its number, and

@@ -35,7 +35,7 @@ Partial Public Class Exportar
                 "max(rtrim(C.NUMCLIENTE)) as NUMCLIENTE,           " &
                 "case when len(max(C.CONDICIONVENTA)) > 0 then max(C.CONDICIONVENTA)            " &
                 "else max(C.NUMCLIENTE) end as NUMCUENTA,            " &
-                "substring(rtrim(max(C.NOMBRE)) + ' ' + rtrim(max(C.APELLIDO)), 1, 100) as DESCLIENTE,   " &
+                "substring(rtrim(isnull(max(C.NOMBRE), '')) + ' ' + rtrim(isnull(max(C.APELLIDO), '')), 1, 100) as DESCLIENTE,   " &
                 "substring(rtrim(max(C.DIRECCION)), 1, 50) as DIRECCION,            " &
                 "isnull(max(V.CODVENDEDOR), 0) as CODVENDEDOR,            " &
                 "cast(max(V.NUMVENDEDOR) as integer) as NUMVENDEDOR,    " &

@@ -171,7 +171,7 @@ Partial Public Class Exportar
                         ' These conversions run outside the per-row Try. A failure here, such as a
                         ' DBNull, ends the whole export through the outer Catch.
                         NUMEROARTICULO = dtDatos.Rows(i).Item("CODIGOORIGINAL")
-                        DESCRIPCION = dtDatos.Rows(i).Item("DESPRODUCTO")
+                        DESCRIPCION = dtDatos.Rows(i).Item("DESPRODUCTO").ToString()
                         NUMFAMILIA = dtDatos.Rows(i).Item("NUMFAMILIA")
                         NUMMARCA = dtDatos.Rows(i).Item("NUMMARCA")
                         NUMLINEA = dtDatos.Rows(i).Item("NUMLINEA")

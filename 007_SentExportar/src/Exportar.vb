@@ -121,7 +121,7 @@ Partial Public Class Exportar
                     desDeposito = ""
                     For i = 0 To dtDatos.Rows.Count - 1
                         numAgencia = dtDatos.Rows(i)("NUMAGENCIA")
-                        desAgencia = dtDatos.Rows(i)("DESAGENCIA")
+                        desAgencia = dtDatos.Rows(i)("DESAGENCIA").ToString()
                         numDeposito = dtDatos.Rows(i)("NUMDEPOSITO")
                         desDeposito = dtDatos.Rows(i)("DESDEPOSITO")
                         'agencia ===============================================
@@ -286,7 +286,7 @@ Partial Public Class Exportar
                     Dim porcentajeiva As Decimal = 0
                     For i = 0 To dtDatos.Rows.Count - 1
                         numiva = dtDatos.Rows(i)("NUMIVA")
-                        desiva = dtDatos.Rows(i)("DESIVA")
+                        desiva = dtDatos.Rows(i)("DESIVA").ToString()
                         porcentajeiva = dtDatos.Rows(i)("PORCENTAJEIVA")
 
                         Try
@@ -402,7 +402,7 @@ Partial Public Class Exportar
                     Dim desmarca As String = ""
                     For i = 0 To dtDatos.Rows.Count - 1
                         numimarca = dtDatos.Rows(i)("NUMMARCA")
-                        desmarca = dtDatos.Rows(i)("DESMARCA")
+                        desmarca = dtDatos.Rows(i)("DESMARCA").ToString()
 
                         Try
                             'MARCA
