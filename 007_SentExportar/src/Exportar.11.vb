@@ -19,8 +19,7 @@ Partial Public Class Exportar
 
         ' Both connections are opened before the Try, so the Finally closes them on every path
         ' that reaches it.
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         Try
             ' The tables are class fields reused across calls. Clearing them keeps rows from an

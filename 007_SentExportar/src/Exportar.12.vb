@@ -15,8 +15,7 @@ Partial Public Class Exportar
 
         ' Opened before the Try; the Finally closes all three on every exit from the Try,
         ' including Return False.
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
         ser3.Abrir(sqlc3)
 
         Try
@@ -303,8 +302,7 @@ Partial Public Class Exportar
             Return False
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
         ser3.Abrir(sqlc3)
 
         Try
@@ -519,8 +517,7 @@ Partial Public Class Exportar
             Return False
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         Try
             Me.dtDatos.Rows.Clear()

@@ -20,8 +20,7 @@ Partial Public Class Exportar
 
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         Try
 
@@ -207,8 +206,7 @@ Partial Public Class Exportar
 
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         Try
 
@@ -367,8 +365,7 @@ Partial Public Class Exportar
 
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         Try
 

@@ -22,8 +22,7 @@ Partial Public Class Exportar
             Return False
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         Try
             Dim codigoEmpresaAJ As Long
@@ -218,8 +217,7 @@ Partial Public Class Exportar
             Return False
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         Try
             Dim codigoEmpresaAJ As Long
@@ -339,8 +337,7 @@ Partial Public Class Exportar
             Return False
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         Try
             Dim codigoEmpresaAJ As Long

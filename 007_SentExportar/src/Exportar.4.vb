@@ -17,8 +17,7 @@ Partial Public Class Exportar
 
         ' Both calls sit outside the Try, so an error from either one is not caught by this method
         ' and Cerrar is not reached.
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         Try
             For i As Integer = 0 To dtCodigos.Rows.Count - 1
@@ -151,8 +150,7 @@ Partial Public Class Exportar
             Return False
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         Try
             For i As Integer = 0 To dtCodigos.Rows.Count - 1
@@ -247,8 +245,7 @@ Partial Public Class Exportar
             Return False
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         Try
             For i As Integer = 0 To dtCodigos.Rows.Count - 1
@@ -343,8 +340,7 @@ Partial Public Class Exportar
             Return False
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         Try
             For i As Integer = 0 To dtCodigos.Rows.Count - 1

@@ -16,8 +16,7 @@ Partial Public Class Exportar
             MsgBox("No existe código de Sucursal - Empresa")
             Return False
         End If
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
         Try
             For irow As Integer = 0 To dtCodigos.Rows.Count - 1
                 ' dtDatos is shared across branches; clearing it keeps Fill from appending this
@@ -223,8 +222,7 @@ Partial Public Class Exportar
             MsgBox("No existe código de Sucursal - Empresa")
             Return False
         End If
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
         Try
             For irow As Integer = 0 To dtCodigos.Rows.Count - 1
                 dtDatos.Rows.Clear()

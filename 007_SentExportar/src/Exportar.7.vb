@@ -27,8 +27,7 @@ Partial Public Class Exportar
 
         ' The Finally below closes both connections, whether the loop completes or an exception
         ' ends it.
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         Try
 

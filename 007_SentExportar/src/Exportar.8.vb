@@ -13,8 +13,7 @@ Partial Public Class Exportar
         Dim codEmpresaAJ As Long, codSucursal As Long
 
         If dtCodigos.Rows.Count = 0 Then MsgBox("No existe código de Sucursal - Empresa") : Return False
-        Me.ser1.Abrir(Me.sqlc1)
-        Me.ser2.Abrir(Me.sqlc2)
+        Me.AbrirConexiones()
 
         If condicionFecha.Trim.Length > 0 Then
             condicionFecha = " and V.FECHAVENTA " & condicionFecha
@@ -422,8 +421,7 @@ Partial Public Class Exportar
         Dim codEmpresaAJ As Long, codSucursal As Long
 
         If dtCodigos.Rows.Count = 0 Then MsgBox("No existe código de Sucursal - Empresa") : Return False
-        Me.ser1.Abrir(Me.sqlc1)
-        Me.ser2.Abrir(Me.sqlc2)
+        Me.AbrirConexiones()
 
         If condicionFecha.Trim.Length > 0 Then
             condicionFecha = " and PE.FECHAPEDIDO " & condicionFecha

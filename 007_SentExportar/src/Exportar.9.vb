@@ -26,8 +26,7 @@ Partial Public Class Exportar
             Return False
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
 
         If condicionFecha.Trim.Length > 0 Then
             condicionFecha = " and V.FECHAVENTA " & condicionFecha

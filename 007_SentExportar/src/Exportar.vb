@@ -80,8 +80,7 @@ Partial Public Class Exportar
             Return False
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
         Try
             Dim codemp, codsuc As Long
             For w = 0 To dtCodigos.Rows.Count - 1
@@ -257,8 +256,7 @@ Partial Public Class Exportar
             Return False
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
         Try
             Dim codemp, codsuc As Long
             For w = 0 To dtCodigos.Rows.Count - 1
@@ -373,8 +371,7 @@ Partial Public Class Exportar
             Return False
         End If
 
-        ser1.Abrir(sqlc1)
-        ser2.Abrir(sqlc2)
+        AbrirConexiones()
         Try
             Dim codemp, codsuc As Long
             For w = 0 To dtCodigos.Rows.Count - 1
