@@ -135,16 +135,9 @@ Partial Public Class Exportar
 
                             End Try
 
-                            ' The date parts are not zero-padded: month 1 day 15 and month 11 day
-                            ' 5 both give "115". ii restarts for each target row, so two failures
-                            ' with the same index in the same minute share one file name.
-                            sPath = sPath & "\Reg_Error\" & _
-                                    "ErrorInsercionLinea_" & Now.Year.ToString & _
-                                                              Now.Month.ToString & _
-                                                              Now.Day.ToString & "_" & _
-                                                              Now.Hour.ToString & _
-                                                              Now.Minute.ToString & "_" & _
-                                                              ii.ToString & ".txt"
+                            ' The date and time are zero-padded, and the branch index i and row
+                            ' index ii keep apart the files of rows that fail in the same minute.
+                            sPath = sPath & "\Reg_Error\ErrorInsercionLinea_" & Now.ToString("yyyyMMdd_HHmm") & "_" & i.ToString & "_" & ii.ToString & ".txt"
 
                             ' File.Create does not make the Reg_Error folder. If it is missing,
                             ' the exception leaves this handler, the outer Catch shows it and the
@@ -304,13 +297,7 @@ Partial Public Class Exportar
 
                             End Try
 
-                            sPath = sPath & "\Reg_Error\" & _
-                                    "ErrorInsercionUMedida_" & Now.Year.ToString & _
-                                                                Now.Month.ToString & _
-                                                                Now.Day.ToString & "_" & _
-                                                                Now.Hour.ToString & _
-                                                                Now.Minute.ToString & "_" & _
-                                                                ii.ToString & ".txt"
+                            sPath = sPath & "\Reg_Error\ErrorInsercionUMedida_" & Now.ToString("yyyyMMdd_HHmm") & "_" & i.ToString & "_" & ii.ToString & ".txt"
 
                             Dim fs As FileStream = File.Create(sPath)
 
@@ -463,13 +450,7 @@ Partial Public Class Exportar
 
                             End Try
 
-                            sPath = sPath & "\Reg_Error\" & _
-                                    "ErrorInsercionZona_" & Now.Year.ToString & _
-                                                             Now.Month.ToString & _
-                                                             Now.Day.ToString & "_" & _
-                                                             Now.Hour.ToString & _
-                                                             Now.Minute.ToString & "_" & _
-                                                             ii.ToString & ".txt"
+                            sPath = sPath & "\Reg_Error\ErrorInsercionZona_" & Now.ToString("yyyyMMdd_HHmm") & "_" & i.ToString & "_" & ii.ToString & ".txt"
 
                             Dim fs As FileStream = File.Create(sPath)
 

@@ -165,10 +165,10 @@ Partial Public Class Exportar
 
                             End Try
 
-                            ' Date parts are not zero padded: hour 9 and minute 7 give "97". The
-                            ' row index j keeps rows failing in the same minute in separate files.
+                            ' The date and time are zero-padded. The branch index i and row index
+                            ' j keep rows failing in the same minute in separate files.
                             ' File.Create replaces an existing file with the same name.
-                            path = path & "\Reg_Error\ErrorInsercionMoneda_" & Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & Now.Hour.ToString & Now.Minute.ToString & "_" & j.ToString & ".txt"
+                            path = path & "\Reg_Error\ErrorInsercionMoneda_" & Now.ToString("yyyyMMdd_HHmm") & "_" & i.ToString & "_" & j.ToString & ".txt"
                             ' The Reg_Error folder must already exist. Otherwise File.Create
                             ' throws, the outer Catch stops the whole export, and the method
                             ' returns False.
@@ -301,7 +301,7 @@ Partial Public Class Exportar
 
                             End Try
 
-                            path = path & "\Reg_Error\ErrorInsercionDivision_" & Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & Now.Hour.ToString & Now.Minute.ToString & "_" & j.ToString & ".txt"
+                            path = path & "\Reg_Error\ErrorInsercionDivision_" & Now.ToString("yyyyMMdd_HHmm") & "_" & i.ToString & "_" & j.ToString & ".txt"
                             Dim fs As FileStream = File.Create(path)
                             Dim info As Byte() = New UTF8Encoding(True).GetBytes("DIVISION" & vbCrLf & _
                                                                                   "codEmpresaAJ: " & codigoEmpresaAJ.ToString & ";" & vbCrLf & _
@@ -419,7 +419,7 @@ Partial Public Class Exportar
 
                             End Try
 
-                            path = path & "\Reg_Error\ErrorInsercionTipo_" & Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & Now.Hour.ToString & Now.Minute.ToString & "_" & j.ToString & ".txt"
+                            path = path & "\Reg_Error\ErrorInsercionTipo_" & Now.ToString("yyyyMMdd_HHmm") & "_" & i.ToString & "_" & j.ToString & ".txt"
                             Dim fs As FileStream = File.Create(path)
                             Dim info As Byte() = New UTF8Encoding(True).GetBytes("TIPO" & vbCrLf & _
                                                                                   "codEmpresaAJ: " & codigoEmpresaAJ.ToString & ";" & vbCrLf & _

@@ -103,11 +103,9 @@ Partial Public Class Exportar
                             Finally
 
                             End Try
-                            ' The row index j keeps apart the files of different failed rows
-                            ' written in the same minute.
-                            Dim rutaArchivo = MiPath & "\Reg_Error\ErrorInsercionRamo_" & _
-                                           Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & _
-                                           Now.Hour.ToString & Now.Minute.ToString & "_" & j.ToString & ".txt"
+                            ' The branch index i and row index j keep apart the files of
+                            ' different failed rows written in the same minute.
+                            Dim rutaArchivo = MiPath & "\Reg_Error\ErrorInsercionRamo_" & Now.ToString("yyyyMMdd_HHmm") & "_" & i.ToString & "_" & j.ToString & ".txt"
                             ' Reg_Error must already exist in the folder worked out above. If
                             ' File.Create throws here, the error leaves the per-row handler, and
                             ' the export stops and returns False. A file with the same name is
@@ -214,9 +212,7 @@ Partial Public Class Exportar
                             Finally
 
                             End Try
-                            Dim rutaArchivo = MiPath & "\Reg_Error\ErrorInsercionCanal_" & _
-                                           Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & _
-                                           Now.Hour.ToString & Now.Minute.ToString & "_" & j.ToString & ".txt"
+                            Dim rutaArchivo = MiPath & "\Reg_Error\ErrorInsercionCanal_" & Now.ToString("yyyyMMdd_HHmm") & "_" & i.ToString & "_" & j.ToString & ".txt"
                             Dim fs As FileStream = File.Create(rutaArchivo)
                             Dim info As Byte() = New UTF8Encoding(True).GetBytes("CANAL;" & vbCrLf & "codEmpresaAJ: " & codEmpresaEEDD.ToString & ";" & _
                                             vbCrLf & "Codigo: " & codCanal.ToString & ";" & vbCrLf & "Canal: " & Descanal.Trim & ";" & vbCrLf & "Error: " & ex.Message & ";" & vbCrLf & "Sentencia: " & sql2.ToString)
@@ -309,9 +305,7 @@ Partial Public Class Exportar
                             Finally
 
                             End Try
-                            Dim rutaArchivo = MiPath & "\Reg_Error\ErrorInsercionClasificacion_" & _
-                                           Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & _
-                                           Now.Hour.ToString & Now.Minute.ToString & "_" & j.ToString & ".txt"
+                            Dim rutaArchivo = MiPath & "\Reg_Error\ErrorInsercionClasificacion_" & Now.ToString("yyyyMMdd_HHmm") & "_" & i.ToString & "_" & j.ToString & ".txt"
                             Dim fs As FileStream = File.Create(rutaArchivo)
                             Dim info As Byte() = New UTF8Encoding(True).GetBytes("CLASIFICACION;" & vbCrLf & "codEmpresaAJ: " & codEmpresaEEDD.ToString & ";" & _
                                             vbCrLf & "Codigo: " & codClasificacion.ToString & ";" & vbCrLf & "Categoria: " & DesClasificacion.Trim & ";" & vbCrLf & "Error: " & ex.Message & ";" & vbCrLf & "Sentencia: " & sql2.ToString)
@@ -414,9 +408,7 @@ Partial Public Class Exportar
                             Finally
 
                             End Try
-                            Dim rutaArchivo = MiPath & "\Reg_Error\ErrorInsercionProveedor_" & _
-                                           Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & _
-                                           Now.Hour.ToString & Now.Minute.ToString & "_" & j.ToString & ".txt"
+                            Dim rutaArchivo = MiPath & "\Reg_Error\ErrorInsercionProveedor_" & Now.ToString("yyyyMMdd_HHmm") & "_" & i.ToString & "_" & j.ToString & ".txt"
                             Dim fs As FileStream = File.Create(rutaArchivo)
                             Dim info As Byte() = New UTF8Encoding(True).GetBytes("PROVEEDOR;" & vbCrLf & "codEmpresaAJ: " & codEmpresaEEDD.ToString & ";" & _
                                             vbCrLf & "Codigo: " & codProveedor.ToString & ";" & vbCrLf & "Proveedor: " & DesProveedor.Trim & ";" & vbCrLf & "Error: " & ex.Message & ";" & vbCrLf & "Sentencia: " & sql2.ToString)

@@ -183,12 +183,11 @@ Partial Public Class Exportar
                                 End If
                             Finally
                             End Try
-                            ' Month, day, hour and minute are not zero-padded. j is the row index
-                            ' within the current branch, so two failures at the same index in the
-                            ' same minute get one name, and File.Create overwrites the earlier
-                            ' file. The Reg_Error folder must exist, or the exception reaches the
-                            ' outer handler.
-                            sPathError = sPathError & "\Reg_Error\ErrorInsercionCuenta_" & Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & Now.Hour.ToString & Now.Minute.ToString & "_" & j.ToString & ".txt"
+                            ' The date and time are zero-padded, and the name carries the branch
+                            ' index irow and the row index j, so failures of one minute keep their
+                            ' own files. The Reg_Error folder must exist, or the exception reaches
+                            ' the outer handler.
+                            sPathError = sPathError & "\Reg_Error\ErrorInsercionCuenta_" & Now.ToString("yyyyMMdd_HHmm") & "_" & irow.ToString & "_" & j.ToString & ".txt"
                             Dim stream1 As FileStream = System.IO.File.Create(sPathError)
                             ' The True flag only affects GetPreamble; GetBytes returns the text
                             ' without a byte-order mark.
@@ -327,7 +326,7 @@ Partial Public Class Exportar
                                     End Try
                                     ' j is the route row, not the day, so failures on several days
                                     ' of one row within a minute share a file name.
-                                    sPathError = sPathError & "\Reg_Error\ErrorInsercionCuentaRuta_" & Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & Now.Hour.ToString & Now.Minute.ToString & "_" & j.ToString & ".txt"
+                                    sPathError = sPathError & "\Reg_Error\ErrorInsercionCuentaRuta_" & Now.ToString("yyyyMMdd_HHmm") & "_" & irow.ToString & "_" & j.ToString & ".txt"
                                     Dim stream1 As FileStream = System.IO.File.Create(sPathError)
                                     Dim temp As New System.Text.UTF8Encoding(True)
                                     Dim bytText As Byte() = temp.GetBytes("CUENTARUTA;" & vbNewLine & "codEmpresaAJ: " & codAJ.ToString & ";" & vbNewLine & "Nro Cuenta: " & numCuenta.ToString & ";" & vbNewLine & "Nro Orden: " & nroOrden.ToString & ";" & vbNewLine & "Dia: " & diaVisita.ToString & ";" & vbNewLine & "Error: " & ex.Message & ";" & vbNewLine & "Sentencia: " & sql2.ToString)

@@ -368,11 +368,10 @@ Partial Public Class Exportar
                                 End If
                             Finally
                             End Try
-                            ' Month, day, hour and minute are not zero-padded: month 3, day 5,
-                            ' 14:07, row 12 gives "...35_147_12.txt". i restarts for each branch,
-                            ' and File.Create truncates an existing file, so a same-named failure
-                            ' within the same minute replaces the earlier file.
-                            lineas = lineas & "\Reg_Error\ErrorInsercionArticulo_" & Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & Now.Hour.ToString & Now.Minute.ToString & "_" & i.ToString & ".txt"
+                            ' The date and time are zero-padded: 5 March 2026 at 14:07, branch 0,
+                            ' row 12 gives "..._20260305_1407_0_12.txt". File.Create truncates an
+                            ' existing file of the same name.
+                            lineas = lineas & "\Reg_Error\ErrorInsercionArticulo_" & Now.ToString("yyyyMMdd_HHmm") & "_" & j.ToString & "_" & i.ToString & ".txt"
                             ' File.Create does not create folders, so Reg_Error must already
                             ' exist. Otherwise this throws into the outer Catch and ends the
                             ' export.

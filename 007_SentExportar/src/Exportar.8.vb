@@ -371,15 +371,7 @@ Partial Public Class Exportar
                             Finally
 
                             End Try
-                            errMsg += "\Reg_Error\" & _
-                                    "ErrorInsercionTransaccionVenta_" & _
-                                    Now.Year.ToString & _
-                                    Now.Month.ToString & _
-                                    Now.Day.ToString & _
-                                    "_" & _
-                                    Now.Hour.ToString & _
-                                    Now.Minute.ToString & _
-                                    "_" & v_dc.ToString & ".txt"
+                            errMsg += "\Reg_Error\ErrorInsercionTransaccionVenta_" & Now.ToString("yyyyMMdd_HHmm") & "_" & i.ToString & "_" & v_dc.ToString & ".txt"
 
                             Dim fs As FileStream = File.Create(errMsg)
                             Dim info As Byte() = New System.Text.UTF8Encoding(True).GetBytes("TRANSACCIONVENTA;" & vbCrLf & _
@@ -545,10 +537,7 @@ Partial Public Class Exportar
                     Catch ex As Exception
                         Dim errMsg As String = New Funcion.Sistema().AppPath(False)
                         If errMsg.EndsWith("bin") Then errMsg = errMsg.Substring(0, errMsg.Length - 4)
-                        errMsg += "\Reg_Error\" & _
-                                "ErrorInsercionTransaccionPedido_" & _
-                                Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & _
-                                Now.Hour.ToString & Now.Minute.ToString & "_" & v_dc.ToString & ".txt"
+                        errMsg += "\Reg_Error\ErrorInsercionTransaccionPedido_" & Now.ToString("yyyyMMdd_HHmm") & "_" & i.ToString & "_" & v_dc.ToString & ".txt"
                         File.WriteAllText(errMsg, "TRANSACCIONPEDIDO;" & vbCrLf & _
                                           "codEmpresaAJ: " & codEmpresaAJ.ToString & ";" & vbCrLf & _
                                           "Pedido: " & fila.Item("NUMPEDIDO").ToString & ";" & vbCrLf & _

@@ -291,7 +291,7 @@ Partial Public Class Exportar
                             Finally
                             End Try
 
-                            res = res & "\Reg_Error\ErrorInsercionTransaccionAnulacion_" & Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & "_" & Now.Hour.ToString & Now.Minute.ToString & "_" & j.ToString & ".txt"
+                            res = res & "\Reg_Error\ErrorInsercionTransaccionAnulacion_" & Now.ToString("yyyyMMdd_HHmm") & "_" & i.ToString & "_" & j.ToString & ".txt"
                             Dim fs As FileStream = File.Create(res)
                             Dim info As Byte() = New UTF8Encoding(True).GetBytes("ANULACION;" & vbCrLf & "codEmpresaAJ: " & idEmpresaAJ.ToString & ";" & vbCrLf & "Factura: " & numFactura.ToString & ";" & vbCrLf & "Agencia: " & numAgencia.ToString & ";" & vbCrLf & "Deposito: " & numDeposito.ToString & ";" & vbCrLf & "Articulo: " & numArticulo.ToString & ";" & vbCrLf & "Error: " & ex.Message & ";" & vbCrLf & "Sentencia: " & sql2.ToString)
                             fs.Write(info, 0, info.Length)
