@@ -277,6 +277,8 @@ Public Class ExportarTransaccionesTests
     <Fact>
     Public Sub GestionExportaLaDevolucionConSuCotizacion()
         Exportacion.Fuente(Dia)
+        ' Product 1 stands on a second line of the sale: its 3 returned units still count once.
+        Ayuda.Ejecutar(False, "INSERT INTO VENTASDETALLE (CODVENTA, CODPRODUCTO, CODSUCURSAL, CANTIDADVENTA, [DESC], IVA, PRECIOVENTABRUTO) VALUES (1, 1, 149, 1, 0, 10, 11000)")
         Using aj As New CodigoAJ("148=6")
             Gestion("15/01/2025")
         End Using

@@ -12,7 +12,7 @@ Public Class InformesTests
     Private Shared Sub Base()
         Empresa("AUDITORIATABLAS", "MODULOUSUARIO", "MODULOS", "SISTEMAS", "USUARIO", "INVENTARIODETALLE", "INVENTARIO", "VENTASDETALLE", "VENTAS", _
                 "COMPRASDETALLE", "COMPRAS", "DEVOLUCIONDETALLE", "DEVOLUCION", "OTPROBLEMADETALLE", "OTCABECERA", "OTTECNICO", "OTPEDIDODETALLE", "OTPEDIDOCABECERA", "OTDEVOLUCIONDETALLE", _
-                "OTDEVOLUCIONCABECERA", "TRANSFERENCIASDETALLE", "TRANFERENCIA", "PRODUCTOS", "COTIZACION", "MONEDA", "TIPOCOMPROBANTE", "SUCURSAL", _
+                "OTDEVOLUCIONCABECERA", "TRANSFERENCIASDETALLE", "TRANFERENCIA", "ORDENCOMPRADETALLE", "ORDENCOMPRA", "PRODUCTOS", "COTIZACION", "MONEDA", "TIPOCOMPROBANTE", "SUCURSAL", _
                 "CLIENTES", "VENDEDOR", "PROVEEDOR")
         E("INSERT INTO MONEDA (CODMONEDA, CODEMPRESA, NUMMONEDA, DESMONEDA, SIMBOLO, DECIMALES, PRIORIDAD) VALUES (1, 1, '1', 'GUARANIES', 'Gs', 0, 1), (2, 1, '2', 'DOLARES', 'US$', 1, 0), (3, 1, '10', 'EUROS', 'E', 1, 0)")
         E("INSERT INTO COTIZACION (CODEMPRESA, CODMONEDA, FACTORCOBRO, FACTORVENTA, FECHAMOVIMIENTO) VALUES (1, 2, 6900, 7000, '20240101'), (1, 2, 7400, 7500, '20240301')")
@@ -65,6 +65,8 @@ Public Class InformesTests
             Assert.Equal(New Object() {"NO", "SI", "SI"}, Col(ds, "Campo4"))
             Assert.Equal("DISTRIBUIDORA", ds.Tables("Cabecera").Rows(0)("Campo1"))
             Assert.Equal(New Object() {"1", "10", "2"}, Col(inf.infMoneda(0), "Campo1"))
+            ' The listing's name heads the seller list.
+            Assert.Equal("VENDEDORES", inf.infVendedor(1, "VENDEDORES").Tables("Cabecera").Rows(0)("Campo2"))
             Vaciar(False, "MONEDA")
             ds = inf.infMoneda(1)
             Assert.Equal(0, ds.Tables("Detalle").Rows.Count)
@@ -184,6 +186,11 @@ Public Class InformesTests
             Dim ds = Nuevo().InfResumenGeneralCompras(1, "GUARANIES", 1D, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", 1)
             Assert.Equal({"05/01/2024", "55", "ACME, SA", "2", "111"}, {Det(ds, "Campo2"), Det(ds, "Campo4"), Det(ds, "Campo5"), Det(ds, "Campo6"), Det(ds, "Campo7")})
             Assert.Equal({15D, 150D, 150D, 1050000D}, {Det(ds, "Numero5"), Det(ds, "Numero7"), Det(ds, "Numero9"), Det(ds, "Numero10")})
+            ' A purchase order names its supplier by surname and first name.
+            E("INSERT INTO ORDENCOMPRA (CODORDENCOMPRA, CODEMPRESA, CODCOMPROBANTE, CODMONEDA, CODPROVEEDOR, CODSUCURSAL, COTIZACION1, FECHAORDEN, NUMORDENCOMPRA) VALUES (1, 1, 4, 1, 1, 1, 1, '20240110', '12')")
+            E("INSERT INTO ORDENCOMPRADETALLE (CODORDENCOMPRA, CODPRODUCTO, CANTIDAD, COSTO) VALUES (1, 2, 3, 500)")
+            ds = Nuevo().InfMovimientoOrden(1, "GUARANIES", 1D, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", 1)
+            Assert.Equal({"12", "ACME SA", 1500D}, {Det(ds, "Campo4"), Det(ds, "Campo5"), Det(ds, "Numero8")})
             Assert.Empty(m.Textos)
         End Using
     End Sub

@@ -33,6 +33,9 @@ Public Class LibreriasTests
         Assert.True(CBool(CallByName(cfg, "Modificar", CallType.Method, Ajustes(cod, "12"))))
         Dim fila = cfg.DsRecorrerDescripcion(cod, 1).Tables(0).Rows.Cast(Of DataRow).Single()
         Assert.Equal({"12", "3", "5.00000"}, {fila("TAMANO1"), fila("CANDECIMALESCANTIDAD").ToString, fila("PORCENDESC")})
+        ' A blank size is stored as NULL, as Insertar does, and reads back as 8.
+        Assert.True(CBool(CallByName(cfg, "Modificar", CallType.Method, Ajustes(cod, ""))))
+        Assert.Equal("8", cfg.DsRecorrerDescripcion(cod, 1).Tables(0).Rows(0)("TAMANO1"))
         Assert.True(cfg.Eliminar(cod.ToString))
         Assert.Equal(0, cfg.DsRecorrerCodigo(1).Tables(0).Rows.Count)
     End Sub
@@ -75,7 +78,7 @@ Public Class LibreriasTests
                        "UNIDADMEDIDA (CODMEDIDA, CODEMPRESA, NUMMEDIDA, DESMEDIDA) VALUES (1, 1, '8', 'UNIDAD')", _
                        "CATEGORIAPRODUCTO (CODCATEGORIA, NUMCATEGORIA, DESCATEGORIA) VALUES (1, '2', 'GENERAL')", _
                        "MONEDA (CODMONEDA, CODEMPRESA, NUMMONEDA, DESMONEDA, DECIMALES) VALUES (1, 1, '1', 'GUARANIES', 0)", _
-                       "COTIZACION (CODEMPRESA, CODMONEDA, FACTORCOBRO, FACTORVENTA, FECHAMOVIMIENTO) VALUES (1, 1, 1, 1, '20240101')", _
+                       "COTIZACION (CODEMPRESA, CODMONEDA, FACTORCOBRO, FACTORVENTA, FECHAMOVIMIENTO) VALUES (1, 1, 1, 1.5, '20240101')", _
                        "TIPOLISTA (CODLISTA, CODEMPRESA, CODMONEDA, NUMLISTA, DESLISTA) VALUES (1, 1, 1, '1', 'MINORISTA')", _
                        "ZONA (CODZONA, CODEMPRESA, NUMZONA, DESZONA) VALUES (1, 1, '9', 'CENTRO')", _
                        "CANALVENTA (CODCANALVENTA, CODEMPRESA, NUMCANALVENTA, DESCANALVENTA) VALUES (1, 1, '2', 'TRADICIONAL')", _
@@ -114,6 +117,7 @@ Public Class LibreriasTests
         Assert.Equal({"COLA", "3", "7", "40"}, fila("SELECT DESCRIPCIONARTICULO, CODDIVISION, CODMARCA, CAST(TOTALEXISTENCIA AS INT) FROM ARTICULO"))
         Assert.Equal({"10", "5", "40"}, fila("SELECT CODAGENCIA, CODDEPOSITO, CAST(EXISTENCIA AS INT) FROM AGENCIADEPOSITOARTICULO"))
         Assert.Equal({"1", "11000"}, fila("SELECT NROLISTAPRECIO, CAST(PRECIO AS INT) FROM DETALLELISTAPRECIO"))
+        Assert.Equal({"15"}, fila("SELECT CAST(MONTOCAMBIO * 10 AS INT) FROM COTIZACION"))
     End Sub
 
 End Class
