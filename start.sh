@@ -17,7 +17,7 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/21) 2>/dev/null; then
 fi
 mkdir -p /tmp/elrivo   # UbicaciónTxt of ElriVo.xml: where the interface files go
 [ $services = 1 ] && exit 0
-dotnet build 003_Distribuidora/src/Distribuidora.vbproj -nologo -v q
-cd 003_Distribuidora/src/bin/Debug
+dotnet build Distribuidora/Distribuidora.vbproj -nologo -v q
+cd Distribuidora/bin/Debug
 export LANG=pt_BR.UTF-8 MONO_IOMAP=all
 if [ -n "$DISPLAY" ]; then exec mono Distribuidora.exe; else exec xvfb-run -a -s "-screen 0 1280x1024x24" mono Distribuidora.exe; fi
