@@ -165,7 +165,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
                             Finally
-                                dr2.Close()
+                                If dr2 IsNot Nothing Then dr2.Close()
                             End Try
 
                         ElseIf dr.Item("CODLINEA") = ESN Then
@@ -204,7 +204,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
                             Finally
-                                dr2.Close()
+                                If dr2 IsNot Nothing Then dr2.Close()
                             End Try
                         ElseIf dr.Item("CODLINEA") = SIMCARD Then
                             sql_rangos = ""
@@ -240,7 +240,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
                             Finally
-                                dr2.Close()
+                                If dr2 IsNot Nothing Then dr2.Close()
                             End Try
                         Else
                             row.Item("Campo10") = "0"

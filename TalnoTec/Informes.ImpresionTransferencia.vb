@@ -130,7 +130,7 @@ Partial Public Class Informes
                             Finally
                                 ' The reader must be closed before cmd2 runs the next product's
                                 ' query on sqlc2.
-                                rgs.Close()
+                                If rgs IsNot Nothing Then rgs.Close()
                             End Try
                         ElseIf dr("CODLINEA") = ESN Then
                             rangos = ""
@@ -158,7 +158,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString())
                             Finally
-                                rgs.Close()
+                                If rgs IsNot Nothing Then rgs.Close()
                             End Try
                         ElseIf dr("CODLINEA") = SIMCARD Then
                             rangos = ""
@@ -185,7 +185,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString())
                             Finally
-                                rgs.Close()
+                                If rgs IsNot Nothing Then rgs.Close()
                             End Try
                         Else
                             ' "0" marks lines that have no range, ESN or SIM block.
