@@ -61,8 +61,6 @@ Partial Public Class Informes
             row.Item("Campo28") = moneda_descripcion
             row.Item("Campo29") = cotizacion
             ds.Tables("Cabecera").Rows.Add(row)
-        Catch ex As SqlException
-            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -240,8 +238,6 @@ Partial Public Class Informes
                 row = ds.Tables("Cabecera").NewRow
                 row.Item("Campo1") = empDescripcion
                 ds.Tables("Cabecera").Rows.Add(row)
-            Catch
-                Throw
             Finally
                 ser.Cerrar(sqlc)
             End Try

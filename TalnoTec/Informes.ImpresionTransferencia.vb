@@ -218,7 +218,7 @@ Partial Public Class Informes
 
         Finally
             ser.Cerrar(sqlc)
-            sqlc2.Close()
+            ser.Cerrar(sqlc2)
         End Try
         Return ds
     End Function
