@@ -58,29 +58,29 @@ Partial Public Class Exportar
             ' NUMCEDULA.
             sql1 = " select distinct  " & _
                 " LTRIM(C.CODCLIENTE) AS ID_CLIENTE, " & _
-                "LTRIM(MAX(C.NOMBRE)) AS NOMBRE," & _
-                " case  when RTRIM(LTRIM(MAX(C.RUC)))= '' then ltrim(MAX(C.NUMCEDULA)) else RTRIM(LTRIM(MAX(C.RUC))) END as RUC, " & _
-                "  LTRIM(MAX(C.DIRECCION)) AS DIRECCION , " & _
+                "ISNULL(LTRIM(MAX(C.NOMBRE)),'') AS NOMBRE," & _
+                " ISNULL(case  when RTRIM(LTRIM(MAX(C.RUC)))= '' then ltrim(MAX(C.NUMCEDULA)) else RTRIM(LTRIM(MAX(C.RUC))) END,'') as RUC, " & _
+                "  ISNULL(LTRIM(MAX(C.DIRECCION)),'') AS DIRECCION , " & _
                 " " & vbCrLf & _
-                               "   case when LTRIM(MAX(len(C.TELEFONO))) >15 then substring (max(C.TELEFONO),1,15) else  LTRIM(MAX(C.TELEFONO)) end AS TELEFONO, " & _
+                               "   ISNULL(case when LTRIM(MAX(len(C.TELEFONO))) >15 then substring (max(C.TELEFONO),1,15) else  LTRIM(MAX(C.TELEFONO)) end,'') AS TELEFONO, " & _
                           "  IsNull(LTRIM(MAX(C.GPS_LATITUD)),'') AS LATITUD, " & _
                           "  IsNull(LTRIM(MAX(C.GPS_LONGITUD)),'') AS LONGITUD, " & _
                           "  LTRIM(MAX(VT.CODVENDEDOR)) AS FK_TRABAJADOR,  " & _
                           " " & vbCrLf & _
                           " LTRIM(MAX(T.CODLISTA)) AS FK_TIPOPRECIO, " & _
-                          " case when LTRIM(MAX(len(C.observacion))) >150 then substring (max(C.OBSERVACION),1,150) else  LTRIM(MAX(C.OBSERVACION)) end AS OBSERVACIONES, '' AS URL_IMAGEN,  " & _
+                          " ISNULL(case when LTRIM(MAX(len(C.observacion))) >150 then substring (max(C.OBSERVACION),1,150) else  LTRIM(MAX(C.OBSERVACION)) end,'') AS OBSERVACIONES, '' AS URL_IMAGEN,  " & _
                           " " & vbCrLf & _
                           " ISNULL(LTRIM(MAX(C.ESTADOCLIENTE)),'0') AS ESTADO, " & _
                           " ISNULL(LTRIM(MAX(CI.DESCIUDAD)),'') AS REGION," & _
                           " ISNULL( LTRIM(MAX(Z.DESZONA)),'') AS PROVINCIA, " & _
                           " ISNULL(LTRIM(MAX(C.BARRIO)),'') AS BARRIO, " & _
-                          " LTRIM(MAX(C.EMAIL)) AS EMAIL," & _
+                          " ISNULL(LTRIM(MAX(C.EMAIL)),'') AS EMAIL," & _
                           " " & vbCrLf & _
                           " '' AS GENERO, " & _
                           " '' AS PROPIETARIO," & _
                           " IsNull(MAX(CONVERT(VARCHAR(10),C.FECHANACIMIENTO,103)),'') AS FNACIMIENTO," & _
                           " '' AS FLAG_CREDITO," & _
-                          " max(case when VT.ESTADO=1 THEN 'INACTIVO' else 'ACTIVO' END) AS DESESTADO, LTRIM(RTRIM(MAX(C.APELLIDO))) AS APELLIDO," & _
+                          " max(case when VT.ESTADO=1 THEN 'INACTIVO' else 'ACTIVO' END) AS DESESTADO, ISNULL(LTRIM(RTRIM(MAX(C.APELLIDO))),'') AS APELLIDO," & _
                           " MAX(DESVENDEDOR) AS DESVENDEDOR " & vbCrLf & _
                           " from clientes C " & vbCrLf & _
                           " left join TIPOLISTA T ON T.CODLISTA= C.CODLISTA " & vbCrLf & _
@@ -90,7 +90,7 @@ Partial Public Class Exportar
                           " inner join VENTASDETALLE VD on VD.CODVENTA = VT.CODVENTA " & vbCrLf & _
                           " inner join VENDEDOR VR on VR.CODVENDEDOR = VT.CODVENDEDOR " & vbCrLf & _
                           " inner join PRODUCTOS P on P.CODPRODUCTO= VD.CODPRODUCTO " & vbCrLf & _
-                          "WHERE C.CODEMPRESA = 1 AND P.CODFAMILIA=2 /*and t.codlista= 3*/" & _
+                          "WHERE C.CODEMPRESA = @CODEMPRESA AND P.CODFAMILIA=2 /*and t.codlista= 3*/" & _
                           " AND VT.FECHAVENTA>= '01/01/2020' " & _
                           " AND VT.FECHAVENTA<=  '" & Now.AddDays(-1).ToShortDateString & "' " & vbCrLf & _
                           "group by C.CODCLIENTE " & vbCrLf & _
@@ -100,6 +100,8 @@ Partial Public Class Exportar
             cmd1.CommandText = sql1
             ' CommandTimeout is in seconds: 300000 s is about 83 hours.
             cmd1.CommandTimeout = 300000
+            cmd1.Parameters.Clear()
+            cmd1.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
 
             dtDetalle = New DataTable
             dtDatos = New DataTable
@@ -169,11 +171,14 @@ Partial Public Class Exportar
                 Next
             Next
 
+            ' A customer whose seller's name matches no worker gets worker 1; one that matches
+            ' keeps its seller. An empty worker table changes nothing.
             For R As Integer = 0 To dtDetalle.Rows.Count - 1
                 For i As Integer = 0 To dtDescripcion.Rows.Count - 1
                     nombre_vendedor = dtDescripcion.Rows(i).Item("NOMBRE").Trim.ToUpper
                     Trabajador_vent = dtDetalle.Rows(R).Item("DESVENDEDOR").Trim.ToUpper
-                    If Trabajador_vent <> nombre_vendedor Then
+                    If Trabajador_vent = nombre_vendedor Then Exit For
+                    If i = dtDescripcion.Rows.Count - 1 Then
                         dtDetalle.Rows(R).Item("FK_TRABAJADOR") = 1
                     End If
 
@@ -227,10 +232,9 @@ Partial Public Class Exportar
                     ' IdCliente.
                     If IdCliente = funcion.Descripcion_Tabla2("ID_CLIENTE", "CLIENTE", "ID_CLIENTE", IdCliente, codEmpresa) Then
                         sql2 = ""
-                        ' Rows are matched by RUC, so every CLIENTE row sharing that RUC receives
-                        ' these values. Name, coordinates, seller, price list, e-mail and birth
-                        ' date are written only on insert.
-                        sql2 = "UPDATE CLIENTE SET RUC = @ruc, DIRECCION = @direccion,  TELEFONO = @telefono, ESTADO = @estado, REGION = @region,  PROVINCIA = @provincia , BARRIO = @barrio WHERE RUC = @ruc"
+                        ' Only this customer's row is updated. Name, coordinates, seller, price
+                        ' list, e-mail and birth date are written only on insert.
+                        sql2 = "UPDATE CLIENTE SET RUC = @ruc, DIRECCION = @direccion,  TELEFONO = @telefono, ESTADO = @estado, REGION = @region,  PROVINCIA = @provincia , BARRIO = @barrio WHERE ID_CLIENTE = @id_cliente"
                         ' cmd2 is reused for every row, so its parameters must be cleared before
                         ' each one is built.
                         cmd2.Parameters.Clear()
@@ -241,6 +245,7 @@ Partial Public Class Exportar
                         cmd2.Parameters.AddWithValue("@region", Region)
                         cmd2.Parameters.AddWithValue("@provincia", Provincia)
                         cmd2.Parameters.AddWithValue("@barrio", Barrio)
+                        cmd2.Parameters.AddWithValue("@id_cliente", IdCliente)
                     Else
                         sql2 = ""
                         ' No column list, so the 20 parameters must stay in the exact column order
@@ -293,8 +298,8 @@ Partial Public Class Exportar
     End Function
 
     ''' <summary>
-    ''' Inserts into FACTURA yesterday's family 2 invoices whose number is not there yet. Existing
-    ''' invoices are never updated.
+    ''' Inserts into FACTURA yesterday's invoices of codEmpresa and FAMILIA whose number is not
+    ''' there yet. Existing invoices are never updated.
     ''' </summary>
     Public Function Exportar_VENTAS(ByVal codEmpresa As Long, ByVal dtCodigos As DataTable, Optional ByVal FAMILIA As String = "") As Boolean
         If (dtCodigos.Rows.Count() = 0) Then
@@ -361,13 +366,16 @@ Partial Public Class Exportar
            " inner join PRODUCTOS P on P.CODPRODUCTO=VD.CODPRODUCTO" & _
            " inner join CLIENTES C  on C.CODCLIENTE=VT.CODCLIENTE" & _
            " inner join VENDEDOR V  on V.CODVENDEDOR=VT.CODVENDEDOR" & _
-           " WHERE V.CODEMPRESA = 1 and CODFAMILIA=2 " & _
+           " WHERE V.CODEMPRESA = @CODEMPRESA and CODFAMILIA = @FAMILIA " & _
            " AND VT.FECHAVENTA='" & Now.AddDays(-1).ToShortDateString & "' " & _
            " group by NUMVENTA "
 
             cmd1.Connection = sqlc1
             cmd1.CommandText = sql1
             cmd1.CommandTimeout = 300000
+            cmd1.Parameters.Clear()
+            cmd1.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
+            cmd1.Parameters.AddWithValue("@FAMILIA", FAMILIA)
 
             dtDetalle = New DataTable
             dtDatos = New DataTable
@@ -416,14 +424,16 @@ Partial Public Class Exportar
                     For i As Integer = 0 To dtDescripcion.Rows.Count - 1
                         nombre_vendedor = dtDescripcion.Rows(i).Item("NOMBRE").Trim.ToUpper
                         TrabajadorV_ = dtDatos.Rows(r).Item("DESVENDEDOR").Trim.ToUpper
-                        If TrabajadorV_ <> nombre_vendedor Then
+                        ' As for customers: worker 1 only when no worker has the seller's name.
+                        If TrabajadorV_ = nombre_vendedor Then Exit For
+                        If i = dtDescripcion.Rows.Count - 1 Then
                             dtDatos.Rows(r).Item("FK_TRABAJADOR") = 1
                         End If
                     Next
                 Next
                 For i As Integer = 0 To dtDatos.Rows.Count - 1
                     IdFactura_ = Me.dtDatos.Rows(i).Item("ID_FACTURA")
-                    NroFactura_ = Me.dtDatos.Rows(i).Item("NRO_VENTA")
+                    NroFactura_ = Me.dtDatos.Rows(i).Item("NRO_VENTA").Trim
                     FkTrabajador_ = Me.dtDatos.Rows(i).Item("FK_TRABAJADOR")
                     FkCliente_ = Me.dtDatos.Rows(i).Item("FK_CLIENTE")
                     FkTipoPago_ = Me.dtDatos.Rows(i).Item("FK_TIPOPAGO")
@@ -448,7 +458,6 @@ Partial Public Class Exportar
                     Anulado_ = Me.dtDatos.Rows(i).Item("FLAG_ANULADA")
 
 
-                    ' A failing invoice is skipped silently.
                     Try
                         sql2 = ""
                         ' Inserts only when the number returned differs from NroFactura_, so an
@@ -487,7 +496,8 @@ Partial Public Class Exportar
                             cmd2.ExecuteNonQuery()
                         End If
                     Catch ex As Exception
-
+                        ' A failing invoice is shown and the loop moves on, as for products.
+                        MsgBox(ex.ToString)
                     End Try
                 Next
             End If
@@ -502,13 +512,13 @@ Partial Public Class Exportar
             ser2.Cerrar(sqlc2)
             ser3.Cerrar(sqlc3)
         End Try
-        ' True is returned even if some invoices failed in the inner Try.
+        ' True is returned even if some invoices failed in the inner Try; each failure was shown.
         Return True
     End Function
 
     ''' <summary>
     ''' Inserts into FACTURA_DETALLE the lines of the invoices Exportar_VENTAS writes (yesterday's
-    ''' family 2 sales), one row per invoice, product and discount. A line already there is
+    ''' FAMILIA sales), one row per invoice, product and discount. A line already there is
     ''' skipped, so a second run adds nothing.
     ''' </summary>
     Public Function Exportar_VENTASDETALLE(ByVal codEmpresa As Long, ByVal dtCodigos As DataTable, Optional ByVal FAMILIA As String = "") As Boolean
@@ -533,13 +543,15 @@ Partial Public Class Exportar
            " inner join PRODUCTOS P on P.CODPRODUCTO=VD.CODPRODUCTO" & _
            " inner join CLIENTES C  on C.CODCLIENTE=VT.CODCLIENTE" & _
            " inner join VENDEDOR V  on V.CODVENDEDOR=VT.CODVENDEDOR" & _
-           " WHERE V.CODEMPRESA = 1 and CODFAMILIA=2 " & _
+           " WHERE V.CODEMPRESA = @CODEMPRESA and CODFAMILIA = @FAMILIA " & _
            " AND VT.FECHAVENTA = @FECHAVENTA " & _
            " group by VT.CODVENTA, VT.NUMVENTA, VD.CODPRODUCTO, VD.[DESC] "
 
             Dim cmdVentas As New SqlClient.SqlCommand(sql1, sqlc1)
             cmdVentas.CommandTimeout = 300000
             cmdVentas.Parameters.AddWithValue("@FECHAVENTA", Today.AddDays(-1))
+            cmdVentas.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
+            cmdVentas.Parameters.AddWithValue("@FAMILIA", FAMILIA)
 
             dtDatos = New DataTable
             da1 = New SqlClient.SqlDataAdapter(cmdVentas)

@@ -38,14 +38,15 @@ Partial Public Class Exportar
             ' one row per product, with MAX choosing one value per column. DESCATEGORIA is
             ' returned so the category can be matched by name below. LINEA is cut to 10
             ' characters. URL_IMAGEN already contains quote characters because the statements
-            ' below put it into SQL text rather than a parameter.
-            sql1 = " select DISTINCT P.CODPRODUCTO AS ID_PRODUCTO, rtrim(max(P.DESPRODUCTO)) AS NOMBRE, rtrim(MAX(P.CODIGOBARRA)) AS CODIGO_BARRAS, " & vbCrLf & _
+            ' below put it into SQL text rather than a parameter. Products are those of codEmpresa
+            ' and FAMILIA.
+            sql1 = " select DISTINCT P.CODPRODUCTO AS ID_PRODUCTO, rtrim(max(P.DESPRODUCTO)) AS NOMBRE, ISNULL(rtrim(MAX(P.CODIGOBARRA)),'') AS CODIGO_BARRAS, " & vbCrLf & _
             " MAX(cast(P.ULTIMOCOSTO as float)) as PRECIO_COMPRA,MAX(I.NUMIVA) AS IVA, MAX(C.CODCATEGORIA) AS FK_CATEGORIA,  " & vbCrLf & _
             "'''''' AS URL_IMAGEN,MAX(CONVERT(VARCHAR(10),P.FECGRA,103)) AS FECHA_REGISTRO,0 AS PALLET, 0 AS VOLUMEN, " & vbCrLf & _
             "0 AS CAJAS,  rtrim(MAX(P.PRODUCTOACTIVO))  AS ESTADO, ISNULL(MAX(cast( round(PS.CANTIDAD, 10,0) as int )),0) AS CANTIDAD," & vbCrLf & _
-            "MAX(cast(round(P.PORCENCOMI,10,0) as int)) AS PORCENTAJE, MAX(R.NUMRUBRO) AS GRUPO, " & _
+            "ISNULL(MAX(cast(round(P.PORCENCOMI,10,0) as int)),0) AS PORCENTAJE, MAX(R.NUMRUBRO) AS GRUPO, " & _
             " case when MAX(len(L.DESLINEA)) >10 then substring (max(l.deslinea),1,10) else MAX(L.DESLINEA) end AS LINEA, rtrim(MAX(F.CODFAMILIA)) AS FAMILIA," & vbCrLf & _
-            "ltrim(MAX(cast(round(p.ULTIMOCOSTO, 15,0) as int ))) AS PRECIO_VENTA,max(C.DESCATEGORIA) as DESCATEGORIA  " & vbCrLf & _
+            "ISNULL(ltrim(MAX(cast(round(PR.PRECIOVENTA, 15,0) as int ))),0) AS PRECIO_VENTA,max(C.DESCATEGORIA) as DESCATEGORIA  " & vbCrLf & _
             "from productos P" & vbCrLf & _
             " inner join CATEGORIAPRODUCTO C on C.CODCATEGORIA = P.CODCATEGORIA" & vbCrLf & _
             " inner join IVA I on I.CODIVA= P.CODIVA" & vbCrLf & _
@@ -54,13 +55,16 @@ Partial Public Class Exportar
             " left join PRECIO PR on PR.CODPRODUCTO = P.CODPRODUCTO" & vbCrLf & _
             " inner join RUBRO R on R.CODRUBRO = P.CODRUBRO" & vbCrLf & _
             " left join PRODUCTOSUCURSAL PS on PS.CODPRODUCTO=P.CODPRODUCTO " & vbCrLf & _
-            "WHERE P.CODEMPRESA = 1 AND P.CODFAMILIA=2 AND PRODUCTOACTIVO = 1 " & vbCrLf & _
+            "WHERE P.CODEMPRESA = @CODEMPRESA AND P.CODFAMILIA = @FAMILIA AND PRODUCTOACTIVO = 1 " & vbCrLf & _
             "group by p.CODPRODUCTO" & vbCrLf & _
             "ORDER BY NOMBRE"
 
             cmd1.Connection = sqlc1
             cmd1.CommandText = sql1
             cmd1.CommandTimeout = 300000
+            cmd1.Parameters.Clear()
+            cmd1.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
+            cmd1.Parameters.AddWithValue("@FAMILIA", FAMILIA)
 
 
             da1 = New SqlDataAdapter(cmd1)
@@ -170,8 +174,8 @@ Partial Public Class Exportar
                             ' The update leaves FK_CATEGORIA and FECHA_REGISTRO unchanged; only a
                             ' new product gets them.
                             sql2 = "UPDATE PRODUCTO SET NOMBRE = @NOMBRE, CODIGO_BARRAS = @CODIGO_BARRAS, " & _
-                                " PRECIO_COMPRA = @PRECIO_COMPRA, IVA = @IVA, URL_IMAGEN = '" & _
-                                strURL_IMAGEN & "', " & _
+                                " PRECIO_COMPRA = @PRECIO_COMPRA, IVA = @IVA, URL_IMAGEN = " & _
+                                strURL_IMAGEN & ", " & _
                                 " PALLET = @PALLET , VOLUMEN = @VOLUMEN, CAJAS = @CAJAS, " & _
                                 "ESTADO = @ESTADO, CANTIDAD = @CANTIDAD, PORCENTAJE=@PORCENTAJE, " & _
                                 "GRUPO =@GRUPO, LINEA= @LINEA, FAMILIA= @FAMILIA, " & _

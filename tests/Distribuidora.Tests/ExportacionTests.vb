@@ -188,6 +188,60 @@ Public Class ExportarDatosBaseTests
     End Sub
 
     <Fact>
+    Public Sub UnaSegundaExportacionActualizaCadaClienteConSuTrabajador()
+        Exportacion.Fuente(Today.AddDays(-1))
+        ' Seller 7 is the worker of that name. Customer 99 shares the RUC of customer 1.
+        Ayuda.Ejecutar(False, "UPDATE VENDEDOR SET CODVENDEDOR = 7")
+        Ayuda.Ejecutar(False, "UPDATE VENTAS SET CODVENDEDOR = 7")
+        Ayuda.Ejecutar(False, "UPDATE CLIENTES SET DIRECCION = NULL, EMAIL = NULL")
+        Ayuda.Vaciar(True, "TRABAJADOR")
+        Ayuda.Ejecutar(True, "INSERT INTO TRABAJADOR (ID_TRABAJADOR, NOMBRE) VALUES (1, 'OFICINA'), (7, 'JUAN PEREZ')")
+        Ayuda.Ejecutar(True, "INSERT INTO CLIENTE (ID_CLIENTE, NOMBRE, RUC, DIRECCION) VALUES (99, 'OTRO', '1234567-8', 'OTRA CALLE')")
+        Using aj As New CodigoAJ("148=6"), m As New Mensajes
+            For vez As Integer = 1 To 2
+                Dim pantalla As New ExportarDatosBase
+                pantalla.Tag = 0
+                pantalla.ShowDialog()
+            Next
+            Assert.Empty(m.Textos)
+        End Using
+        Assert.Equal({"", "OTRA CALLE"}, Ayuda.Tabla(True, "SELECT DIRECCION FROM CLIENTE ORDER BY ID_CLIENTE").Rows.Cast(Of DataRow).Select(Function(r) r(0)).ToArray())
+        Assert.Equal(7, CInt(Exportacion.Fila("SELECT FK_TRABAJADOR FROM CLIENTE WHERE ID_CLIENTE = 1")(0)))
+        Assert.Equal(7, CInt(Exportacion.Fila("SELECT FK_TRABAJADOR FROM FACTURA WHERE NRO_FACTURA = 1001")(0)))
+        ' The update keeps the empty image and the sale price is the price list's.
+        Dim p As DataRow = Exportacion.Fila("SELECT URL_IMAGEN, PRECIO_VENTA FROM PRODUCTO WHERE ID_PRODUCTO = 1")
+        Assert.Equal({"", "11000"}, {p(0).ToString, CDbl(p(1)).ToString})
+    End Sub
+
+    <Fact>
+    Public Sub UnaFacturaQueNoSeGrabaSeAvisa()
+        Exportacion.Fuente(Today.AddDays(-1))
+        Ayuda.Ejecutar(True, "INSERT INTO FACTURA (ID_FACTURA, NRO_FACTURA) VALUES (1, 555)")
+        Using aj As New CodigoAJ("148=6"), m As New Mensajes
+            Dim pantalla As New ExportarDatosBase
+            pantalla.Tag = 0
+            pantalla.ShowDialog()
+            Assert.Single(m.Textos)
+        End Using
+        Assert.Equal(0, Ayuda.Tabla(True, "SELECT * FROM FACTURA WHERE NRO_FACTURA = 1001").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub LosProductosSonLosDeLaFamiliaDadaAunSinCodigoDeBarras()
+        Exportacion.Fuente(Today.AddDays(-1))
+        Ayuda.Ejecutar(False, "INSERT INTO FAMILIA (CODFAMILIA, CODEMPRESA, DESFAMILIA, NUMFAMILIA) VALUES (3, 1, 'LACTEOS', '3')")
+        Ayuda.Ejecutar(False, "UPDATE PRODUCTOS SET CODFAMILIA = 3, CODIGOBARRA = NULL, PORCENCOMI = NULL WHERE CODPRODUCTO = 2")
+        Dim codigos As New DataTable
+        codigos.Columns.Add("CODSUCURSAL") : codigos.Columns.Add("CODEMPRESA")
+        codigos.Rows.Add("148", "6")
+        Using m As New Mensajes
+            Assert.True(New SentExportar.Exportar().Exportar_PRODUCTOS(1, codigos, "3"))
+            Assert.Empty(m.Textos)
+        End Using
+        Assert.Equal("GASEOSA NARANJA", Exportacion.Fila("SELECT NOMBRE FROM PRODUCTO")(0))
+    End Sub
+
+    <Fact>
     Public Sub UnaSucursalSinCodigoNoExportaNada()
         Exportacion.Fuente(Today.AddDays(-1))
         Using aj As New CodigoAJ("999=6"), m As New Mensajes
@@ -293,6 +347,23 @@ Public Class ExportarTransaccionesTests
     End Sub
 
     <Fact>
+    Public Sub GestionDeOtraAgenciaUsaSuNumeroComoDeposito()
+        Exportacion.Fuente(Dia)
+        Ayuda.Ejecutar(False, "INSERT INTO SUCURSAL (CODSUCURSAL, CODSUCURSALPERTENECE, CODEMPRESA, DESSUCURSAL, NUMSUCURSAL) VALUES (20, NULL, 1, 'CASA 20', '20'), (21, 20, 1, 'DEPOSITO 21', '21')")
+        Exportacion.Pedido(2, 9002, 20, Dia, {1, 1})
+        Exportacion.Venta(3, 1003, 20, 0, Dia, 2)
+        Ayuda.Ejecutar(False, "INSERT INTO VENTASDETALLE (CODVENTA, CODPRODUCTO, CODSUCURSAL, CANTIDADVENTA, [DESC], IVA, PRECIOVENTABRUTO) VALUES (3, 1, 21, 1, 0, 10, 11000)")
+        Ayuda.Ejecutar(False, "INSERT INTO DEVOLUCION (CODDEVOLUCION, CODEMPRESA, CODCLIENTE, CODMONEDA, CODSUCURSAL, CODVENTA, FECHADEVOLUCION, NUMDEVOLUCION, " &
+            "TOTALEXENTA, TOTALGRAVADA, TOTALIVA) VALUES (2, 1, 1, 1, 21, 3, @p0, '7002', 0, 10000, 1000)", Dia)
+        Ayuda.Ejecutar(False, "INSERT INTO DEVOLUCIONDETALLE (CODDEVOLUCION, CODPRODUCTO, CANTIDADDEVUELTA, IVA, PRECIOBRUTO) VALUES (2, 1, 1, 10, 11000)")
+        Using aj As New CodigoAJ("20=6")
+            Gestion("15/01/2025")
+        End Using
+        Assert.Equal({20D, 20D}, {"CODAGENCIA", "CODDEPOSITO"}.Select(Function(c) CDec(Exportacion.Fila("SELECT * FROM TRANSACCIONVENTA WHERE NROFACTURA = 1003")(c))).ToArray())
+        Assert.Equal({20D, 20D}, {"CODAGENCIA", "CODDEPOSITO"}.Select(Function(c) CDec(Exportacion.Fila("SELECT * FROM DEVOLUCION WHERE NROCOMPROBANTE = 7002")(c))).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub GestionFiltraUnaFechaOUnRango()
         Exportacion.Fuente(Dia)
         Exportacion.Pedido(2, 9002, 148, New Date(2025, 2, 1), {1, 1})
@@ -338,7 +409,8 @@ Public Class ExportarTransaccionesTests
     <Fact>
     Public Sub UnaVentaQueFallaQuedaEnSuArchivoDeError()
         Exportacion.Fuente(Dia)
-        ' Branch 1 maps to no agency and depot of the target, so its sale cannot be written.
+        ' Branch 1, numbered 40000, is past the target's agency codes, so its sale cannot be written.
+        Ayuda.Ejecutar(False, "UPDATE SUCURSAL SET NUMSUCURSAL = '40000' WHERE CODSUCURSAL = 1")
         Exportacion.Pedido(2, 9002, 1, Dia, {1, 1})
         Exportacion.Venta(3, 1003, 1, 0, Dia, 2)
         Ayuda.Ejecutar(False, "INSERT INTO VENTASDETALLE (CODVENTA, CODPRODUCTO, CODSUCURSAL, CANTIDADVENTA, [DESC], IVA, PRECIOVENTABRUTO) VALUES (3, 1, 1, 1, 0, 10, 11000)")
@@ -346,7 +418,7 @@ Public Class ExportarTransaccionesTests
         For Each f As String In Directory.GetFiles(errores, "ErrorInsercion*.txt")
             File.Delete(f)
         Next
-        Using aj As New CodigoAJ("1=6")
+        Using aj As New CodigoAJ("40000=6")
             Assert.Equal({"Se han exportado las transacciones con éxito."}, Gestion("15/01/2025").ToArray())
         End Using
         Assert.Equal(0, Exportacion.Cuenta("TRANSACCIONVENTA"))
