@@ -155,6 +155,7 @@ Partial Public Class Exportar
 
                         If numVendedor.Trim = "0" Then numVendedor = "NULL"
                         numAgencia = dtDetalle.Rows(j).Item("NUMAGENCIA")
+                        numDeposito = numAgencia
 
                         Select Case numAgencia
                             Case "148"

@@ -136,6 +136,8 @@ Partial Public Class Exportar
                         End If
 
                         codAgencia = dtDetalle.Rows(i)("NUMAGENCIA")
+                        ' The depot is the agency number, except for agency 148 (10, depot 5).
+                        codDeposito = codAgencia
                         Select Case codAgencia
                             Case "148"
                                 codAgencia = "10"

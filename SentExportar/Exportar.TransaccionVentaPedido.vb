@@ -191,6 +191,7 @@ Partial Public Class Exportar
                             v_nroVendedor = "NULL"
                         End If
                         v_nroAgencia = dtDetalle.Rows(v_dc).Item("NUMAGENCIA")
+                        v_nroDeposito = v_nroAgencia
                         Select Case v_nroAgencia
                             Case "148"
                                 v_nroAgencia = "10"
