@@ -26,7 +26,7 @@ Public Class SentImports
     Dim da As SqlDataAdapter
 
     Public Function CARGAR_ImportStore(ByVal codempresa As Int64, Optional ByVal condiciones As String = "") As DataTable
-        dtDescripcion.Rows.Clear()
+        dtDescripcion = New DataTable("DESCRIPCION")
         ser.Abrir(sqlc)
         sql = ""
 
@@ -65,7 +65,7 @@ Public Class SentImports
     End Function
 
     Public Function CARGAR_ImportRegionUser(ByVal codempresa As Int64) As DataTable
-        dtDescripcion.Rows.Clear()
+        dtDescripcion = New DataTable("DESCRIPCION")
         ser.Abrir(sqlc)
         sql = ""
 
@@ -100,7 +100,7 @@ Public Class SentImports
     End Function
 
     Public Function CARGAR_ImportVisit_ANTES(ByVal codempresa As Int64, Optional ByVal condiciones As String = "") As DataTable
-        dtDescripcion.Rows.Clear()
+        dtDescripcion = New DataTable("DESCRIPCION")
         ser.Abrir(sqlc)
         sql = ""
 
@@ -134,7 +134,7 @@ Public Class SentImports
     End Function
 
     Public Function CARGAR_ImportVisit(ByVal codempresa As Int64, ByVal fecha1 As String, ByVal fecha2 As String, Optional ByVal condiciones As String = "") As DataTable
-        dtDescripcion.Rows.Clear()
+        dtDescripcion = New DataTable("DESCRIPCION")
         ser.Abrir(sqlc)
         sql = ""
 
@@ -172,7 +172,7 @@ Public Class SentImports
     End Function
 
     Public Function CARGAR_ImportOrderInvoice(ByVal codempresa As Int64, ByVal condiciones As String) As DataTable
-        dtDescripcion.Rows.Clear()
+        dtDescripcion = New DataTable("DESCRIPCION")
         ser.Abrir(sqlc)
         sql = ""
 
@@ -219,7 +219,7 @@ Public Class SentImports
     End Function
 
     Public Function CARGAR_ImportStock_antes(ByVal codempresa As Int64, ByVal fecha1 As String, ByVal fecha2 As String, ByVal condiciones As String) As DataTable
-        dtDescripcion.Rows.Clear()
+        dtDescripcion = New DataTable("DESCRIPCION")
         ser.Abrir(sqlc)
 
         fecha1 = "01/" + fecha1.Substring(3, 7)
@@ -307,7 +307,7 @@ Public Class SentImports
 
 
     Public Function CARGAR_ImportStock(ByVal codempresa As Int64, ByVal fecha1 As String, ByVal fecha2 As String, ByVal condiciones As String) As DataTable
-        dtDescripcion.Rows.Clear()
+        dtDescripcion = New DataTable("DESCRIPCION")
         ser.Abrir(sqlc)
 
         fecha1 = "01/" + fecha1.Substring(3, 7)
@@ -396,7 +396,7 @@ Public Class SentImports
 
 
     Public Function CARGAR_ImportOrderItemInvoice(ByVal codempresa As Int64, Optional ByVal condiciones As String = "") As DataTable
-        dtDescripcion.Rows.Clear()
+        dtDescripcion = New DataTable("DESCRIPCION")
         ser.Abrir(sqlc)
         sql = ""
 
@@ -418,7 +418,7 @@ Public Class SentImports
               " INNER JOIN CLIENTES C ON PR.CODCLIENTE = C.CODCLIENTE  " & _
               " INNER JOIN RUTAS R ON VEN.CODRUTA = R.CODRUTA  " & _
               " WHERE PR.CODEMPRESA = " & codempresa & " AND PR.CODVENTAS IS NOT NULL  " & condiciones & _
-              "  AND P.CODIGOORIGINAL IS NOT NULL AND P.CODIGOORIGINAL> 9999 AND P.CODIGOORIGINAL< 10000000 " & _
+              "  AND P.CODIGOORIGINAL IS NOT NULL AND P.CODIGOORIGINAL> 9999 AND P.CODIGOORIGINAL< 100000000 " & _
               " GROUP BY PR.NUMPRESUPUESTO, PRD.CODPRODUCTO " & _
               " ORDER BY PR.NUMPRESUPUESTO "
 
@@ -437,7 +437,7 @@ Public Class SentImports
     End Function
 
     Public Function CARGAR_DATOS(ByVal codempresa As Int64, Optional ByVal condiciones As String = "") As DataTable
-        dtDescripcion.Rows.Clear()
+        dtDescripcion = New DataTable("DESCRIPCION")
         ser.Abrir(sqlc)
         sql = ""
 
@@ -464,7 +464,7 @@ Public Class SentImports
 
 
     Public Function CARGAR_ImportQuota(ByVal codempresa As Int64, Optional ByVal condiciones As String = "") As DataTable
-        dtDescripcion.Rows.Clear()
+        dtDescripcion = New DataTable("DESCRIPCION")
         ser.Abrir(sqlc)
         sql = ""
 

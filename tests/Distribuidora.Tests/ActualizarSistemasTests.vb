@@ -71,6 +71,11 @@ Public Class ActualizarSistemasTests
                 IO.File.Delete(IO.Path.Combine(Ftp, nombre))
             Next
             f.Close()
+            ' One SentImports serves every file: each load is a table of its own.
+            Dim cargas As New SentImport.SentImports
+            Dim rutas As DataTable = cargas.CARGAR_DATOS(1)
+            Assert.Equal(2, cargas.CARGAR_ImportRegionUser(1).Rows.Count)
+            Assert.Equal({2, 3}, {rutas.Rows.Count, rutas.Columns.Count})
         Finally
             IO.File.WriteAllText(xml, config)
             IO.Directory.Delete(carpeta, True)
