@@ -493,6 +493,15 @@ Public Class ImportStock
             condiciones = condiciones & "AND PS.FECGRA <= CAST('" & Fecha2.FechaCadena & "' AS DATETIME) "
         End If
 
+        ' Existencia, as in the Stock export: Activas with stock, Desactiva without; Todas adds no
+        ' condition.
+        If RadioButton1.Checked Then
+            condiciones = condiciones & "AND PS.CANTIDAD > 0 "
+        End If
+        If RadioButton2.Checked Then
+            condiciones = condiciones & "AND PS.CANTIDAD = 0 "
+        End If
+
 
     End Sub
 

@@ -44,10 +44,13 @@ Public Class Ventas
         " INNER JOIN PRODUCTOS PRO ON PRO.CODPRODUCTO = VD.CODPRODUCTO " & _
         " WHERE V.CODEMPRESA = " & codempresa & _
         " AND VD.[DESC] <> 100 " & _
+        " AND V.FECHAVENTA >= @FECHA " & _
         condiciones & " "
         Try
             cmd.Connection = sqlc
             cmd.CommandText = sql
+            cmd.Parameters.Clear()
+            cmd.Parameters.AddWithValue("@FECHA", CDate(fecha))
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception

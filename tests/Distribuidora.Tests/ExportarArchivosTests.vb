@@ -143,6 +143,12 @@ Public Class ExportarArchivosTests
                  String.Join(T, "101", "123456", "2", "3", "10", "1500", "00000000000000000001", "2", "7", "4500"), _
                  String.Join(T, "102", "123456", "1", "4", "0", "75", "00000000000000000003", "1", "4", "300")}, _
                 Exportar(f.cmdCargar, f.cmdExportar, "^ImportOrderItemInvoiceItem_\d{14}\.txt$"))
+        ' An eight-digit product code is within the bound that orders and stock use too.
+        Ejecutar(False, "UPDATE PRODUCTOS SET CODIGOORIGINAL = '12345678' WHERE CODPRODUCTO = 2")
+        Destino(f.direccion, f.cmddireccion)
+        f.Fecha1.Text = "01/03/2026"
+        f.Fecha2.Text = "31/03/2026"
+        Assert.Equal(3, Exportar(f.cmdCargar, f.cmdExportar, "^ImportOrderItemInvoiceItem_").Length)
     End Sub
 
     <Fact>
@@ -267,6 +273,16 @@ Public Class ExportarArchivosTests
         v.TextBox4.Text = "23"
         v.TextBox5.Text = "23"
         Assert.EndsWith("2026032020260320", Exportar(v.cmdCargar, v.cmdExportar, "^10005057sal").Single)
+        ' The library's own date: lines of sales from March 12 on.
+        Assert.Equal(3, New SentVentas.Ventas().CARGAR_DATOS(1, "12/03/2026").Rows.Count)
+
+        ' ImportStock: Desactiva keeps the product without stock (23456, branch S2).
+        Dim i As ImportStock = Abrir(Of ImportStock)(Function(m) m.mnuImportStock)
+        Destino(i.direccion, i.cmddireccion)
+        i.Fecha1.Text = "01/02/2026"
+        i.Fecha2.Text = "31/03/2026"
+        i.RadioButton2.Checked = True
+        Assert.StartsWith("23456" & T & "S2" & T, Exportar(i.cmdCargar, i.cmdExportar, "^ImportStock_").Single)
 
         ' ImportOrderInvoice: a single day, April 1 -> order 103 only.
         Dim o As ImportOrderInvoice = Abrir(Of ImportOrderInvoice)(Function(m) m.mnuImportOrderInvoice)
