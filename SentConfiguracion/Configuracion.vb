@@ -98,7 +98,8 @@ Public Class Configuracion
         Try
             ' Numeric settings use Val, which reads leading digits with '.' as the decimal point
             ' whatever the culture. Val("12abc") is 12 and Val("2,5") is 2. Anything that yields 0
-            ' (empty, non-numeric or "0") is stored as NULL. Str always writes '.' and puts a
+            ' (empty, non-numeric or "0") is stored as NULL; PorcenDesc, a percentage, is read with
+            ' the current culture instead. Str always writes '.' and puts a
             ' leading space before non-negative values, so Str(2.5) is " 2.5", which SQL accepts.
             If Val(canDecimalesImporte) = 0 Then
                 canDecimalesImporte = "NULL"
@@ -148,10 +149,10 @@ Public Class Configuracion
             Else
                 CalcDesc = Str(Val(CalcDesc))
             End If
-            If Val(PorcenDesc) = 0 Then
+            If PorcenDesc = "" OrElse PorcenDesc = 0 Then
                 PorcenDesc = "NULL"
             Else
-                PorcenDesc = Str(Val(PorcenDesc))
+                PorcenDesc = Str(CDbl(PorcenDesc))
             End If
             If Val(ConCostopp) = 0 Then
                 ConCostopp = "NULL"

@@ -22,8 +22,12 @@ Public Class LibreriasTests
         Ejecutar(False, "INSERT INTO MONEDA (CODMONEDA, CODEMPRESA, NUMMONEDA, DESMONEDA) VALUES (1, 1, 'GS', 'GUARANIES'), (2, 1, 'US', 'DOLARES')")
         Ejecutar(False, "INSERT INTO PLANCUENTAS (CODPLANCUENTA, NUMPLANCUENTA, DESPLANCUENTA) VALUES (3, '4.1.01', 'DIF. CAMBIO PAGOS'), (4, '4.1.02', 'DIF. CAMBIO COBROS')")
         Dim cfg As New SentConfiguracion.Configuracion
-        Dim cod As Long = CallByName(cfg, "Insertar", CallType.Method, Ajustes(0, "9"))
+        ' The discount percentage is typed with the culture's decimal comma.
+        Dim alta() As Object = Ajustes(0, "9")
+        alta(12) = "2,5"
+        Dim cod As Long = CallByName(cfg, "Insertar", CallType.Method, alta)
         Assert.Equal(1L, cod)
+        Assert.Equal("2.50000", cfg.DsRecorrerDescripcion(cod, 1).Tables(0).Rows(0)("PORCENDESC"))
         Assert.Equal(New Object() {1}, cfg.DsRecorrerCodigo(1).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0)).ToArray())
         Dim rd = cfg.BuscarConfiguracion(1)
         Assert.True(rd.Read())
