@@ -160,8 +160,6 @@ Partial Public Class Exportar
                         Select Case numAgencia
                             Case "148"
                                 numAgencia = "10" : numDeposito = "5"
-                            Case "4"
-                                numDeposito = "4"
                         End Select
 
                         codMoneda = dtDetalle.Rows(j).Item("CODMONEDA")

@@ -142,8 +142,6 @@ Partial Public Class Exportar
                             Case "148"
                                 codAgencia = "10"
                                 codDeposito = "5"
-                            Case "4"
-                                codDeposito = "4"
                         End Select
 
                         codMoneda = dtDetalle.Rows(i)("CODMONEDA")

@@ -196,8 +196,6 @@ Partial Public Class Exportar
                             Case "148"
                                 v_nroAgencia = "10"
                                 v_nroDeposito = "5"
-                            Case "4"
-                                v_nroDeposito = "4"
                             Case Else
 
                         End Select

@@ -73,6 +73,13 @@ Friend Module Exportacion
             "VALUES (@p0, 1, 1, 1, @p4, @p2, 1, @p3, @p5, 0, @p1, 0, 1, 4400, 0, 136000, 13600)", codigo, numero.ToString, sucursal, estado, pedido, fecha)
     End Sub
 
+    ''' <summary>The unattended base-data export, as Principal.Main runs it before the login.</summary>
+    Friend Sub Arranque()
+        Dim pantalla As New ExportarDatosBase
+        pantalla.Tag = 0
+        pantalla.ShowDialog()
+    End Sub
+
     ''' <summary>One row of IXSATOR_INTERCAMBIO, failing the test when there is not exactly one.</summary>
     Friend Function Fila(ByVal sql As String, ByVal ParamArray valores() As Object) As DataRow
         Dim dt As DataTable = Ayuda.Tabla(True, sql, valores)
@@ -138,12 +145,8 @@ Public Class ExportarDatosBaseTests
     Public Sub ElInicioExportaProductosClientesFacturasYLineasSinDuplicar()
         Exportacion.Fuente(Today.AddDays(-1))
         Using aj As New CodigoAJ("148=6"), m As New Mensajes
-            For vez As Integer = 1 To 2
-                ' As Principal.Main does before the login.
-                Dim pantalla As New ExportarDatosBase
-                pantalla.Tag = 0
-                pantalla.ShowDialog()
-            Next
+            Exportacion.Arranque()
+            Exportacion.Arranque()
             Assert.Empty(m.Textos)
         End Using
         Dim p As DataRow = Exportacion.Fila("SELECT * FROM PRODUCTO WHERE ID_PRODUCTO = 1")
@@ -198,11 +201,8 @@ Public Class ExportarDatosBaseTests
         Ayuda.Ejecutar(True, "INSERT INTO TRABAJADOR (ID_TRABAJADOR, NOMBRE) VALUES (1, 'OFICINA'), (7, 'JUAN PEREZ')")
         Ayuda.Ejecutar(True, "INSERT INTO CLIENTE (ID_CLIENTE, NOMBRE, RUC, DIRECCION) VALUES (99, 'OTRO', '1234567-8', 'OTRA CALLE')")
         Using aj As New CodigoAJ("148=6"), m As New Mensajes
-            For vez As Integer = 1 To 2
-                Dim pantalla As New ExportarDatosBase
-                pantalla.Tag = 0
-                pantalla.ShowDialog()
-            Next
+            Exportacion.Arranque()
+            Exportacion.Arranque()
             Assert.Empty(m.Textos)
         End Using
         Assert.Equal({"", "OTRA CALLE"}, Ayuda.Tabla(True, "SELECT DIRECCION FROM CLIENTE ORDER BY ID_CLIENTE").Rows.Cast(Of DataRow).Select(Function(r) r(0)).ToArray())
@@ -218,9 +218,7 @@ Public Class ExportarDatosBaseTests
         Exportacion.Fuente(Today.AddDays(-1))
         Ayuda.Ejecutar(True, "INSERT INTO FACTURA (ID_FACTURA, NRO_FACTURA) VALUES (1, 555)")
         Using aj As New CodigoAJ("148=6"), m As New Mensajes
-            Dim pantalla As New ExportarDatosBase
-            pantalla.Tag = 0
-            pantalla.ShowDialog()
+            Exportacion.Arranque()
             Assert.Single(m.Textos)
         End Using
         Assert.Equal(0, Ayuda.Tabla(True, "SELECT * FROM FACTURA WHERE NRO_FACTURA = 1001").Rows.Count)
